@@ -1,0 +1,10 @@
+Namespace EpubValidation
+    Friend Enum ChoiceKind As Integer
+        ''' <summary>
+        ''' Zero value, so an unassigned ChoiceKind variable or field defaults to None.
+        ''' </summary>
+        None = 0
+        Primary = 1
+        Secondary = 2
+    End Enum
+End Namespace

@@ -1,0 +1,579 @@
+Imports System.Drawing
+Imports System.IO
+Imports System.Windows.Forms
+Imports App.Strings
+
+Namespace EpubValidation
+''' <summary>
+''' Shows one EpubReport as a summary line over a read-only text view of report.BuildSummary(), with
+''' buttons to copy that text or save it as a file.
+''' </summary>
+Friend NotInheritable Class ValidationReportForm
+    Inherits Form
+
+    ''' <summary>
+    ''' Kept after construction because the save handler reads EpubPath from it to suggest a folder
+    ''' and file name.
+    ''' </summary>
+    Private ReadOnly report As EpubReport
+
+    ''' <summary>
+    ''' The report must be assigned and the form Font set before BuildLayout runs, because the
+    ''' layout reads the report's counts and derives the bold summary font from the form Font.
+    ''' </summary>
+    Public Sub New(report As EpubReport)
+        AppInfo.SetIcon(Me)
+        Me.report = report
+        Text = StringTable.GetString650()
+        StartPosition = FormStartPosition.CenterParent
+        MinimumSize = New Size(720, 560)
+        Size = New Size(880, 700)
+        Font = New Font(StringTable.GetString1(), 10)
+        AutoScaleMode = AutoScaleMode.Dpi
+        BuildLayout()
+    End Sub
+
+    Private Sub BuildLayout()
+        ' Three rows: the summary and the button strip take their natural height, and the middle
+        ' row with the report text gets all remaining space, so only the text grows when the
+        ' window is resized.
+        Dim root As New TableLayoutPanel() With {
+            .Dock = DockStyle.Fill,
+            .ColumnCount = 1,
+            .RowCount = 3,
+            .Padding = New Padding(14)
+        }
+        root.RowStyles.Add(New RowStyle(SizeType.AutoSize))
+        root.RowStyles.Add(New RowStyle(SizeType.Percent, 100))
+        root.RowStyles.Add(New RowStyle(SizeType.AutoSize))
+        Controls.Add(root)
+
+        Dim summaryText As String
+        ' Errors take precedence: 2 errors and 5 warnings shows both counts, 0 errors and 3
+        ' warnings shows only the warning count, and zero of both shows the third message.
+        If report.ErrorCount > 0 Then
+            summaryText = StringTable.GetString822() & report.ErrorCount.ToString() & StringTable.GetString823() & report.WarningCount.ToString()
+        ElseIf report.WarningCount > 0 Then
+            summaryText = StringTable.GetString824() & report.WarningCount.ToString()
+        Else
+            summaryText = StringTable.GetString825()
+        End If
+        Dim summary As New Label() With {
+            .Text = summaryText,
+            .AutoSize = True,
+            .Dock = DockStyle.Top,
+            .Font = New Font(Font, FontStyle.Bold),
+            .Margin = New Padding(0, 0, 0, 10)
+        }
+        root.Controls.Add(summary, 0, 0)
+
+        ' reportTextBox is a field created in the partial class, so it exists before this runs and
+        ' the copy and save handlers can read the same text later.
+        reportTextBox.Dock = DockStyle.Fill
+        reportTextBox.Multiline = True
+        reportTextBox.ReadOnly = True
+        reportTextBox.ScrollBars = ScrollBars.Both
+        ' With wrapping off and both scroll bars on, long report lines stay on one line and scroll
+        ' horizontally.
+        reportTextBox.WordWrap = False
+        reportTextBox.Font = New Font(StringTable.GetString1(), 9.5F)
+        reportTextBox.Text = report.BuildSummary()
+        root.Controls.Add(reportTextBox, 0, 1)
+
+        ' Buttons flow right to left, so the first one added (close) ends up rightmost, then save,
+        ' then copy.
+        Dim buttons As New FlowLayoutPanel() With {
+            .Dock = DockStyle.Fill,
+            .AutoSize = True,
+            .FlowDirection = FlowDirection.RightToLeft,
+            .WrapContents = False,
+            .Margin = New Padding(0, 10, 0, 0)
+        }
+        Dim closeButton As New Button() With {
+            .Text = StringTable.GetString8(),
+            .AutoSize = True,
+            .Padding = New Padding(12, 5, 12, 5)
+        }
+        AddHandler closeButton.Click, Sub()
+                                          Close()
+                                      End Sub
+        buttons.Controls.Add(closeButton)
+
+        Dim saveButton As New Button() With {
+            .Text = StringTable.GetString826(),
+            .AutoSize = True,
+            .Padding = New Padding(12, 5, 12, 5)
+        }
+        AddHandler saveButton.Click, AddressOf SaveReportButton_Click
+        buttons.Controls.Add(saveButton)
+
+        Dim copyButton As New Button() With {
+            .Text = StringTable.GetString827(),
+            .AutoSize = True,
+            .Padding = New Padding(12, 5, 12, 5)
+        }
+        AddHandler copyButton.Click, AddressOf CopyReportButton_Click
+        buttons.Controls.Add(copyButton)
+
+        root.Controls.Add(buttons, 0, 2)
+        ' Close is both the accept and cancel button, so Enter and Escape both close the dialog.
+        AcceptButton = closeButton
+        CancelButton = closeButton
+    End Sub
+
+    ''' <summary>
+    ''' Copies the text box contents, not a fresh BuildSummary, so it matches what the user sees.
+    ''' </summary>
+    Private Sub CopyReportButton_Click(sender As Object, e As EventArgs)
+        Try
+            ' Clipboard.SetText throws on an empty string and when another process holds the
+            ' clipboard; the catch turns any such failure into a warning box.
+            Clipboard.SetText(reportTextBox.Text)
+            MessageBox.Show(Me, StringTable.GetString828(), StringTable.GetString650(), MessageBoxButtons.OK, MessageBoxIcon.Information)
+        Catch ex As Exception
+            MessageBox.Show(Me, ex.Message, StringTable.GetString479(), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Suggests a file next to the e-book, then writes the report text only if the user confirms
+    ''' the dialog.
+    ''' </summary>
+    Private Sub SaveReportButton_Click(sender As Object, e As EventArgs)
+        Using dialog As New SaveFileDialog()
+            dialog.Title = StringTable.GetString829()
+            dialog.Filter = StringTable.GetString830()
+            dialog.DefaultExt = StringTable.GetString476()
+            dialog.AddExtension = True
+            ' Any failure while deriving the suggested folder and name is swallowed, so the dialog
+            ' still opens with its default location.
+            Try
+                ' For an EpubPath of C:\Books\novel.epub this gives C:\Books and novel, and the
+                ' proposed file name is novel followed by the table suffix.
+                Dim directoryName = Path.GetDirectoryName(report.EpubPath)
+                Dim fileNameWithoutExt = Path.GetFileNameWithoutExtension(report.EpubPath)
+                ' A bare file name yields an empty directory, in which case InitialDirectory is
+                ' left unset.
+                If Not String.IsNullOrWhiteSpace(directoryName) Then
+                    dialog.InitialDirectory = directoryName
+                End If
+                dialog.FileName = fileNameWithoutExt & StringTable.GetString831()
+            Catch
+            End Try
+
+            ' Cancelling the dialog writes nothing.
+            If dialog.ShowDialog(Me) <> DialogResult.OK Then
+                Return
+            End If
+
+            ' UTF8Encoding(False) writes UTF-8 without a byte order mark, and an existing file of
+            ' that name is overwritten.
+            File.WriteAllText(dialog.FileName, reportTextBox.Text, New System.Text.UTF8Encoding(False))
+        End Using
+    End Sub
+
+End Class
+
+''' <summary>
+''' Lets the user pick or auto-detect three file paths, shows whether each file exists, and on apply
+''' checks them and saves or clears each stored setting.
+''' </summary>
+Friend NotInheritable Class SettingsForm
+    Inherits Form
+
+    ''' <summary>
+    ''' LoadConfigFiles runs after BuildLayout so the detected paths and status texts go into
+    ''' controls that are already placed in the grid.
+    ''' </summary>
+    Public Sub New()
+        AppInfo.SetIcon(Me)
+        Text = StringTable.GetString832() & AppInfo.DisplayName
+        StartPosition = FormStartPosition.CenterParent
+        MinimumSize = New Size(760, 380)
+        Size = New Size(860, 430)
+        Font = New Font(StringTable.GetString1(), 10)
+        AutoScaleMode = AutoScaleMode.Dpi
+        BuildLayout()
+        LoadConfigFiles()
+    End Sub
+
+    Private Sub BuildLayout()
+        ' Rows are title, description, the settings grid taking the remaining height, and the
+        ' button strip.
+        Dim root As New TableLayoutPanel() With {
+            .Dock = DockStyle.Fill,
+            .ColumnCount = 1,
+            .RowCount = 4,
+            .Padding = New Padding(18)
+        }
+        root.RowStyles.Add(New RowStyle(SizeType.AutoSize))
+        root.RowStyles.Add(New RowStyle(SizeType.AutoSize))
+        root.RowStyles.Add(New RowStyle(SizeType.Percent, 100))
+        root.RowStyles.Add(New RowStyle(SizeType.AutoSize))
+        Controls.Add(root)
+
+        Dim titleLabel As New Label() With {
+            .Text = StringTable.GetString833(),
+            .AutoSize = True,
+            .Font = New Font(Font.FontFamily, 14, FontStyle.Bold),
+            .Margin = New Padding(0, 0, 0, 6)
+        }
+        root.Controls.Add(titleLabel, 0, 0)
+
+        Dim descriptionLabel As New Label() With {
+            .Text = StringTable.GetString834(),
+            .AutoSize = True,
+            .Margin = New Padding(0, 0, 0, 14)
+        }
+        root.Controls.Add(descriptionLabel, 0, 1)
+
+        Dim settingsGrid As New TableLayoutPanel() With {
+            .Dock = DockStyle.Top,
+            .ColumnCount = 4,
+            .RowCount = 3,
+            .AutoSize = True,
+            .Margin = New Padding(0)
+        }
+        ' The first column has a fixed width of 145 so the three name labels line up; the path
+        ' column takes all spare width, and the two button columns fit their buttons.
+        settingsGrid.ColumnStyles.Add(New ColumnStyle(SizeType.Absolute, 145))
+        settingsGrid.ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 100))
+        settingsGrid.ColumnStyles.Add(New ColumnStyle(SizeType.AutoSize))
+        settingsGrid.ColumnStyles.Add(New ColumnStyle(SizeType.AutoSize))
+        root.Controls.Add(settingsGrid, 0, 2)
+
+        ' Each row pairs a text box and status label from the partial class with a browse handler
+        ' and a handler that reruns detection on the current text.
+        AddConfigRow(settingsGrid, 0, StringTable.GetString39(), purifyRuleTextBox, purifyRuleStatusLabel, AddressOf HtmlRuleBrowseButton_Click, AddressOf HtmlRuleOpenEditorButton_Click)
+        AddConfigRow(settingsGrid, 1, StringTable.GetString448(), chineseEnvTextBox, chineseEnvStatusLabel, AddressOf ChineseEnvBrowseButton_Click, AddressOf ChineseEnvOpenEditorButton_Click)
+        AddConfigRow(settingsGrid, 2, StringTable.GetString835(), englishEnvTextBox, englishEnvStatusLabel, AddressOf EnglishEnvBrowseButton_Click, AddressOf EnglishEnvOpenEditorButton_Click)
+
+        ' Right-to-left flow puts apply rightmost, then close, then about.
+        Dim buttons As New FlowLayoutPanel() With {
+            .Dock = DockStyle.Bottom,
+            .AutoSize = True,
+            .FlowDirection = FlowDirection.RightToLeft,
+            .WrapContents = False,
+            .Margin = New Padding(0, 16, 0, 0)
+        }
+        Dim applyButton As New Button() With {
+            .Text = StringTable.GetString836(),
+            .AutoSize = False,
+            .Height = 38,
+            .Width = 118,
+            .Padding = New Padding(0)
+        }
+        AddHandler applyButton.Click, AddressOf ApplyButton_Click
+        buttons.Controls.Add(applyButton)
+
+        Dim closeButton As New Button() With {
+            .Text = StringTable.GetString602(),
+            .AutoSize = False,
+            .Height = 38,
+            .Width = 100,
+            .Padding = New Padding(0),
+            .Margin = New Padding(8, 0, 0, 0)
+        }
+        AddHandler closeButton.Click, Sub()
+                                          ' Close sets Cancel explicitly so a caller can tell it
+                                          ' apart from the OK set by a successful apply.
+                                          DialogResult = System.Windows.Forms.DialogResult.Cancel
+                                          Close()
+                                      End Sub
+        buttons.Controls.Add(closeButton)
+
+        Dim aboutButton As New Button() With {
+            .Text = StringTable.GetString837(),
+            .AutoSize = False,
+            .Height = 38,
+            .Width = 118,
+            .Padding = New Padding(0),
+            .Margin = New Padding(8, 0, 0, 0)
+        }
+        AddHandler aboutButton.Click, Sub()
+                                          ' The about form is shown modally and disposed when it
+                                          ' closes.
+                                          Using aboutForm As New MainForm2()
+                                              aboutForm.ShowDialog(Me)
+                                          End Using
+                                      End Sub
+        buttons.Controls.Add(aboutButton)
+
+        root.Controls.Add(buttons, 0, 3)
+        ' Enter runs the same validation and save as clicking apply; Escape closes without saving.
+        AcceptButton = applyButton
+        CancelButton = closeButton
+    End Sub
+
+    ''' <summary>
+    ''' Shared and driven only by its parameters, so all three rows get identical layout; row styles
+    ''' are appended in call order, so rows must be added as 0, 1, 2 for each style to match its
+    ''' row.
+    ''' </summary>
+    Private Shared Sub AddConfigRow(grid As TableLayoutPanel, rowIndex As Integer, labelText As String, textBox As TextBox, statusLabel As Label, browseClick As EventHandler, openClick As EventHandler)
+        grid.RowStyles.Add(New RowStyle(SizeType.AutoSize))
+
+        Dim nameLabel As New Label() With {
+            .Text = labelText,
+            .AutoSize = True,
+            .Anchor = AnchorStyles.Left,
+            .Margin = New Padding(0, 10, 8, 10)
+        }
+        grid.Controls.Add(nameLabel, 0, rowIndex)
+
+        ' A nested one-column table stacks the path box above its status label inside one grid
+        ' cell.
+        Dim pathContainer As New TableLayoutPanel() With {
+            .Dock = DockStyle.Fill,
+            .ColumnCount = 1,
+            .RowCount = 2,
+            .AutoSize = True,
+            .Margin = New Padding(0, 4, 8, 4)
+        }
+        With pathContainer.RowStyles
+            .Add(New RowStyle(SizeType.AutoSize))
+            .Add(New RowStyle(SizeType.AutoSize))
+        End With
+
+        textBox.Dock = DockStyle.Top
+        pathContainer.Controls.Add(textBox, 0, 0)
+
+        statusLabel.AutoSize = True
+        statusLabel.Margin = New Padding(0, 3, 0, 0)
+        pathContainer.Controls.Add(statusLabel, 0, 1)
+        grid.Controls.Add(pathContainer, 1, rowIndex)
+
+        Dim browseButton As New Button() With {
+            .Text = StringTable.GetString620(),
+            .AutoSize = False,
+            .Width = 82,
+            .Height = 34,
+            .Padding = New Padding(0),
+            .Anchor = AnchorStyles.Top,
+            .Margin = New Padding(0, 5, 6, 0)
+        }
+        AddHandler browseButton.Click, browseClick
+        grid.Controls.Add(browseButton, 2, rowIndex)
+
+        Dim openButton As New Button() With {
+            .Text = StringTable.GetString838(),
+            .AutoSize = False,
+            .Width = 92,
+            .Height = 34,
+            .Padding = New Padding(0),
+            .Anchor = AnchorStyles.Top,
+            .Margin = New Padding(0, 5, 0, 0)
+        }
+        AddHandler openButton.Click, openClick
+        grid.Controls.Add(openButton, 3, rowIndex)
+    End Sub
+
+    ''' <summary>
+    ''' Fills every box from detection and then refreshes all three status labels in one pass.
+    ''' </summary>
+    Private Sub LoadConfigFiles()
+        purifyRuleTextBox.Text = InstallLocator.FindInstallPath(StringTable.GetString444())
+        chineseEnvTextBox.Text = EpubCheckRunner.FindValidatorJar(StringTable.GetString444())
+        ' Unlike the first two rows, detection here is seeded with the box's current text.
+        englishEnvTextBox.Text = EpubCheckRunner.FindJavaExecutable(englishEnvTextBox.Text.Trim())
+        UpdateConfigFileStatus()
+    End Sub
+
+    ''' <summary>
+    ''' Only existence is checked here; the extension and file name rules are enforced when
+    ''' applying. File.Exists returns false for an empty path, so a blank box shows the missing
+    ''' status.
+    ''' </summary>
+    Private Sub UpdateConfigFileStatus()
+        SetConfigStatus(purifyRuleStatusLabel, File.Exists(purifyRuleTextBox.Text), StringTable.GetString839(), StringTable.GetString840())
+        SetConfigStatus(chineseEnvStatusLabel, File.Exists(chineseEnvTextBox.Text), StringTable.GetString839(), StringTable.GetString840())
+        SetConfigStatus(englishEnvStatusLabel, File.Exists(englishEnvTextBox.Text), StringTable.GetString839(), StringTable.GetString840())
+    End Sub
+
+    ''' <summary>
+    ''' Both states use the same prefix and differ only in the appended text and the colour: dark
+    ''' green when the file exists, firebrick when it is missing.
+    ''' </summary>
+    Private Shared Sub SetConfigStatus(label As Label, exists As Boolean, existsText As String, missingText As String)
+        If exists Then
+            label.Text = StringTable.GetString841() & existsText
+            label.ForeColor = Color.DarkGreen
+        Else
+            label.Text = StringTable.GetString841() & missingText
+            label.ForeColor = Color.Firebrick
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' CheckFileExists makes the dialog refuse names that do not exist, so a confirmed pick always
+    ''' shows the found status; cancelling leaves the box unchanged.
+    ''' </summary>
+    Private Sub HtmlRuleBrowseButton_Click(sender As Object, e As EventArgs)
+        Using dialog As New OpenFileDialog()
+            dialog.Title = StringTable.GetString842()
+            dialog.Filter = StringTable.GetString843()
+            dialog.CheckFileExists = True
+            SetInitialFileDialogPath(dialog, purifyRuleTextBox.Text)
+
+            If dialog.ShowDialog(Me) <> DialogResult.OK Then
+                Return
+            End If
+
+            purifyRuleTextBox.Text = dialog.FileName
+            UpdateConfigFileStatus()
+        End Using
+    End Sub
+
+    Private Sub ChineseEnvBrowseButton_Click(sender As Object, e As EventArgs)
+        Using dialog As New OpenFileDialog()
+            dialog.Title = StringTable.GetString844()
+            dialog.Filter = StringTable.GetString845()
+            dialog.CheckFileExists = True
+            SetInitialFileDialogPath(dialog, chineseEnvTextBox.Text)
+
+            If dialog.ShowDialog(Me) <> DialogResult.OK Then
+                Return
+            End If
+
+            chineseEnvTextBox.Text = dialog.FileName
+            UpdateConfigFileStatus()
+        End Using
+    End Sub
+
+    Private Sub EnglishEnvBrowseButton_Click(sender As Object, e As EventArgs)
+        Using dialog As New OpenFileDialog()
+            dialog.Title = StringTable.GetString846()
+            dialog.Filter = StringTable.GetString847()
+            dialog.CheckFileExists = True
+            SetInitialFileDialogPath(dialog, englishEnvTextBox.Text)
+
+            If dialog.ShowDialog(Me) <> DialogResult.OK Then
+                Return
+            End If
+
+            englishEnvTextBox.Text = dialog.FileName
+            UpdateConfigFileStatus()
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Replaces the box with whatever the locator returns for the trimmed current text, then
+    ''' refreshes the status.
+    ''' </summary>
+    Private Sub HtmlRuleOpenEditorButton_Click(sender As Object, e As EventArgs)
+        purifyRuleTextBox.Text = InstallLocator.FindInstallPath(purifyRuleTextBox.Text.Trim())
+        UpdateConfigFileStatus()
+    End Sub
+
+    Private Sub ChineseEnvOpenEditorButton_Click(sender As Object, e As EventArgs)
+        chineseEnvTextBox.Text = EpubCheckRunner.FindValidatorJar(chineseEnvTextBox.Text.Trim())
+        UpdateConfigFileStatus()
+    End Sub
+
+    Private Sub EnglishEnvOpenEditorButton_Click(sender As Object, e As EventArgs)
+        englishEnvTextBox.Text = EpubCheckRunner.FindJavaExecutable(englishEnvTextBox.Text.Trim())
+        UpdateConfigFileStatus()
+    End Sub
+
+    ''' <summary>
+    ''' All three paths are checked before anything is saved, so one bad path stops the apply with
+    ''' its warning and nothing is persisted or cleared.
+    ''' </summary>
+    Private Sub ApplyButton_Click(sender As Object, e As EventArgs)
+        If Not ValidateConfigFilePath(purifyRuleTextBox.Text, StringTable.GetString460(), StringTable.GetString39()) Then
+            Return
+        End If
+
+        If Not ValidateChineseEnvPath(chineseEnvTextBox.Text) Then
+            Return
+        End If
+
+        If Not ValidateEnglishEnvPath(englishEnvTextBox.Text) Then
+            Return
+        End If
+
+        ' A blank box clears the stored setting and an existing file is saved; validation above
+        ' has already rejected any other non-blank value.
+        If String.IsNullOrWhiteSpace(purifyRuleTextBox.Text) Then
+            InstallLocator.ClearSavedPath()
+        ElseIf File.Exists(purifyRuleTextBox.Text) Then
+            InstallLocator.SaveInstallPath(purifyRuleTextBox.Text)
+        End If
+
+        If String.IsNullOrWhiteSpace(chineseEnvTextBox.Text) Then
+            EpubCheckRunner.ClearJarPath()
+        ElseIf File.Exists(chineseEnvTextBox.Text) Then
+            EpubCheckRunner.SaveJarPath(chineseEnvTextBox.Text)
+        End If
+
+        If String.IsNullOrWhiteSpace(englishEnvTextBox.Text) Then
+            EpubCheckRunner.ClearJavaPath()
+        ElseIf File.Exists(englishEnvTextBox.Text) Then
+            EpubCheckRunner.SaveJavaPath(englishEnvTextBox.Text)
+        End If
+
+        ' OK is set only after every setting has been written.
+        DialogResult = System.Windows.Forms.DialogResult.OK
+        Close()
+    End Sub
+
+    ''' <summary>
+    ''' Blank is valid and means clear the setting; otherwise the file must exist and its extension
+    ''' must match ignoring case. Path.GetExtension keeps the leading dot, so C:\a\b.TXT yields
+    ''' .TXT.
+    ''' </summary>
+    Private Function ValidateConfigFilePath(filePath As String, extension As String, fileTypeDisplayName As String) As Boolean
+        If String.IsNullOrWhiteSpace(filePath) OrElse (File.Exists(filePath) AndAlso String.Equals(Path.GetExtension(filePath), extension, StringComparison.OrdinalIgnoreCase)) Then
+            Return True
+        End If
+
+        MessageBox.Show(Me, fileTypeDisplayName & StringTable.GetString848(), StringTable.GetString849(), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Stricter than an extension check: the whole file name must equal the expected name ignoring
+    ''' case, so a renamed copy of the file is rejected.
+    ''' </summary>
+    Private Function ValidateChineseEnvPath(filePath As String) As Boolean
+        If String.IsNullOrWhiteSpace(filePath) OrElse (File.Exists(filePath) AndAlso String.Equals(Path.GetFileName(filePath), StringTable.GetString445(), StringComparison.OrdinalIgnoreCase)) Then
+            Return True
+        End If
+
+        MessageBox.Show(Me, StringTable.GetString850(), StringTable.GetString849(), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Same rule as the previous check, with a different expected file name and message.
+    ''' </summary>
+    Private Function ValidateEnglishEnvPath(filePath As String) As Boolean
+        If String.IsNullOrWhiteSpace(filePath) OrElse (File.Exists(filePath) AndAlso String.Equals(Path.GetFileName(filePath), StringTable.GetString453(), StringComparison.OrdinalIgnoreCase)) Then
+            Return True
+        End If
+
+        MessageBox.Show(Me, StringTable.GetString851(), StringTable.GetString849(), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Opens the dialog at the folder of the current path with that file preselected; a blank path
+    ''' leaves the dialog defaults.
+    ''' </summary>
+    Private Shared Sub SetInitialFileDialogPath(dialog As OpenFileDialog, filePath As String)
+        If String.IsNullOrWhiteSpace(filePath) Then
+            Return
+        End If
+
+        ' GetFullPath resolves a relative path against the current directory; malformed paths
+        ' throw, and the catch lets the dialog open anyway.
+        Try
+            Dim fullPath = Path.GetFullPath(filePath)
+            dialog.InitialDirectory = Path.GetDirectoryName(fullPath)
+            dialog.FileName = Path.GetFileName(fullPath)
+        Catch
+        End Try
+    End Sub
+
+End Class
+End Namespace
