@@ -32,9 +32,9 @@ Namespace EpubValidation
         ''' </summary>
         Private Shared ReadOnly WordMlNs As XNamespace = XNamespace.Get(Global.App.Strings.StringTable.x())
         Private Shared ReadOnly DublinCoreNs As XNamespace = XNamespace.Get(Global.App.Strings.StringTable.aD())
-        Private Shared ReadOnly DrawingNs As XNamespace = XNamespace.Get(Global.App.Strings.StringTable.ad())
+        Private Shared ReadOnly DrawingNs As XNamespace = XNamespace.Get(Global.App.Strings.StringTable.dC())
         Private Shared ReadOnly RelationshipsNs As XNamespace = XNamespace.Get(Global.App.Strings.StringTable.aE())
-        Private Shared ReadOnly WpDrawingNs As XNamespace = XNamespace.Get(Global.App.Strings.StringTable.ae())
+        Private Shared ReadOnly WpDrawingNs As XNamespace = XNamespace.Get(Global.App.Strings.StringTable.dD())
         Private Shared ReadOnly PackageRelationshipsNs As XNamespace = XNamespace.Get(Global.App.Strings.StringTable.aF())
 
         ''' <summary>
@@ -50,7 +50,7 @@ Namespace EpubValidation
             ' ZipFile.OpenRead throws if the path cannot be opened; this method does no existence
             ' check of its own, unlike ReadDocxBook.
             Using archive As ZipArchive = ZipFile.OpenRead(docxPath)
-                Dim coreEntry As ZipArchiveEntry = archive.GetEntry(Global.App.Strings.StringTable.af())
+                Dim coreEntry As ZipArchiveEntry = archive.GetEntry(Global.App.Strings.StringTable.dE())
                 ' A package without the metadata entry is not an error: the caller gets a
                 ' CoreMetadata with its default values. A missing root, title or creator element
                 ' also leaves that field untouched. Found values are trimmed of surrounding
@@ -60,7 +60,7 @@ Namespace EpubValidation
                     Dim doc As XDocument = XDocument.Load(stream)
                     If doc.Root IsNot Nothing Then
                         Dim titleEl As XElement = doc.Root.Element(DublinCoreNs + Global.App.Strings.StringTable.aG())
-                        Dim creatorEl As XElement = doc.Root.Element(DublinCoreNs + Global.App.Strings.StringTable.ag())
+                        Dim creatorEl As XElement = doc.Root.Element(DublinCoreNs + Global.App.Strings.StringTable.dF())
                         If titleEl IsNot Nothing Then metadata.Title = titleEl.Value.Trim()
                         If creatorEl IsNot Nothing Then metadata.Creator = creatorEl.Value.Trim()
                     End If
@@ -82,7 +82,7 @@ Namespace EpubValidation
             Using archive As ZipArchive = ZipFile.OpenRead(docxPath)
                 Dim documentEntry As ZipArchiveEntry = archive.GetEntry(Global.App.Strings.StringTable.Y())
                 If documentEntry Is Nothing Then
-                    Throw New InvalidDataException(Global.App.Strings.StringTable.ah())
+                    Throw New InvalidDataException(Global.App.Strings.StringTable.dG())
                 End If
                 ' Each auxiliary part is loaded in its own Try block and starts as an empty
                 ' case-insensitive map. If styles, images or hyperlink targets fail to load, the
@@ -99,28 +99,28 @@ Namespace EpubValidation
                 Try
                     relationshipMap = LoadEmbeddedImageMap(archive, book.Warnings)
                 Catch ex As Exception
-                    book.Warnings.Add(Global.App.Strings.StringTable.ai() + ex.Message)
+                    book.Warnings.Add(Global.App.Strings.StringTable.dH() + ex.Message)
                 End Try
                 Dim hyperlinkTargetMap As Dictionary(Of String, String) = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
                 Try
                     hyperlinkTargetMap = LoadRelationshipTargetMap(archive, Global.App.Strings.StringTable.aJ())
                 Catch ex As Exception
-                    book.Warnings.Add(Global.App.Strings.StringTable.aj() + ex.Message)
+                    book.Warnings.Add(Global.App.Strings.StringTable.dI() + ex.Message)
                 End Try
 
                 ' Notes from the two note parts are loaded before the body so that
                 ' ResolveDocxNoteLabels can match body references against them at the end. A
                 ' failure in either part only adds a warning and drops that part's notes.
                 Try
-                    book.Notes.AddRange(LoadOpenXmlNotes(archive, Global.App.Strings.StringTable.aK(), Global.App.Strings.StringTable.ak(), Global.App.Strings.StringTable.aL(), styleMap))
+                    book.Notes.AddRange(LoadOpenXmlNotes(archive, Global.App.Strings.StringTable.aK(), Global.App.Strings.StringTable.dJ(), Global.App.Strings.StringTable.aL(), styleMap))
                 Catch ex As Exception
-                    book.Warnings.Add(Global.App.Strings.StringTable.al() + ex.Message)
+                    book.Warnings.Add(Global.App.Strings.StringTable.dK() + ex.Message)
                 End Try
 
                 Try
-                    book.Notes.AddRange(LoadOpenXmlNotes(archive, Global.App.Strings.StringTable.aM(), Global.App.Strings.StringTable.am(), Global.App.Strings.StringTable.aN(), styleMap))
+                    book.Notes.AddRange(LoadOpenXmlNotes(archive, Global.App.Strings.StringTable.aM(), Global.App.Strings.StringTable.dL(), Global.App.Strings.StringTable.aN(), styleMap))
                 Catch ex As Exception
-                    book.Warnings.Add(Global.App.Strings.StringTable.an() + ex.Message)
+                    book.Warnings.Add(Global.App.Strings.StringTable.dM() + ex.Message)
                 End Try
 
                 Using stream As Stream = documentEntry.Open()
@@ -134,10 +134,10 @@ Namespace EpubValidation
                     Catch ex As System.Xml.XmlException
                         Throw New InvalidDataException(Global.App.Strings.StringTable.aO(), ex)
                     End Try
-                    If doc.Root Is Nothing Then Throw New InvalidDataException(Global.App.Strings.StringTable.ao())
+                    If doc.Root Is Nothing Then Throw New InvalidDataException(Global.App.Strings.StringTable.dN())
 
-                    Dim bodyEl As XElement = doc.Root.Element(WordMlNs + Global.App.Strings.StringTable.y())
-                    If bodyEl Is Nothing Then Throw New InvalidDataException(Global.App.Strings.StringTable.ao())
+                    Dim bodyEl As XElement = doc.Root.Element(WordMlNs + Global.App.Strings.StringTable.hE())
+                    If bodyEl Is Nothing Then Throw New InvalidDataException(Global.App.Strings.StringTable.dN())
 
                     ' Page layout and the TOC entries are read from the whole body before the
                     ' paragraph loop. The loop relies on WordTocEntries already being filled in
@@ -156,27 +156,27 @@ Namespace EpubValidation
                     Dim expectedWordImageCount As Integer = _
                         bodyEl.Descendants(WordMlNs + Global.App.Strings.StringTable.aP()).ToList().Count
                     Dim expectedWordRubyCount As Integer = _
-                        bodyEl.Descendants(WordMlNs + Global.App.Strings.StringTable.ap()).ToList().Count
+                        bodyEl.Descendants(WordMlNs + Global.App.Strings.StringTable.hG()).ToList().Count
                     Dim expectedWordCommentReferenceCount As Integer = _
                         bodyEl.Descendants(WordMlNs + Global.App.Strings.StringTable.aQ()).ToList().Count
                     Dim expectedWordFootnoteReferenceCount As Integer = _
-                        bodyEl.Descendants(WordMlNs + Global.App.Strings.StringTable.aq()).ToList().Count
+                        bodyEl.Descendants(WordMlNs + Global.App.Strings.StringTable.dP()).ToList().Count
                     Dim expectedWordEndnoteReferenceCount As Integer = _
                         bodyEl.Descendants(WordMlNs + Global.App.Strings.StringTable.aR()).ToList().Count
-                    ' The hyperlink count adds every element named by StringTable.ar() to those
+                    ' The hyperlink count adds every element named by StringTable.dQ() to those
                     ' StringTable.aS() elements whose Bc() attribute contains the GetString899()
                     ' text in any letter case. Each matching element counts once, however many
                     ' runs it contains.
                     Dim expectedHyperlinkCount As Integer = _
-                        bodyEl.Descendants(WordMlNs + Global.App.Strings.StringTable.ar()).ToList().Count + _
+                        bodyEl.Descendants(WordMlNs + Global.App.Strings.StringTable.dQ()).ToList().Count + _
                         bodyEl.Descendants(WordMlNs + Global.App.Strings.StringTable.aS()).Where(Function(hyperlink As XElement) _
-                            GetWordAttributeValue(hyperlink, WordMlNs + Global.App.Strings.StringTable.Bc()).IndexOf( _
+                            GetWordAttributeValue(hyperlink, WordMlNs + Global.App.Strings.StringTable.eE()).IndexOf( _
                                 Global.App.Strings.StringTable.GetString899(), _
                                 StringComparison.OrdinalIgnoreCase) >= 0).ToList().Count
-                    ' This counts StringTable.[as]() elements whose text content contains the
+                    ' This counts StringTable.hH() elements whose text content contains the
                     ' GetString899() text, ignoring case.
                     Dim expectedFieldHyperlinkCount As Integer = _
-                        bodyEl.Descendants(WordMlNs + Global.App.Strings.StringTable.[as]()).Where(Function(hyperlink As XElement) _
+                        bodyEl.Descendants(WordMlNs + Global.App.Strings.StringTable.hH()).Where(Function(hyperlink As XElement) _
                             hyperlink.Value.IndexOf( _
                                 Global.App.Strings.StringTable.GetString899(), _
                                 StringComparison.OrdinalIgnoreCase) >= 0).ToList().Count
@@ -209,13 +209,13 @@ Namespace EpubValidation
                     ' The count is formatted with InvariantCulture and placed between two fixed
                     ' message parts, giving one warning for all plain-text fallbacks.
                     If omittedWordParagraphCount > 0 Then
-                        book.Warnings.Add(Global.App.Strings.StringTable.at() + omittedWordParagraphCount.ToString( _
+                        book.Warnings.Add(Global.App.Strings.StringTable.dR() + omittedWordParagraphCount.ToString( _
                             CultureInfo.InvariantCulture) + Global.App.Strings.StringTable.aU())
                     End If
 
                     If tableCount > 0 Then
                         book.Warnings.Add(String.Format( _
-                                Global.App.Strings.StringTable.au(), tableCount))
+                                Global.App.Strings.StringTable.dS(), tableCount))
                     End If
 
                     ' Image runs are counted only in body and table paragraphs read into
@@ -245,7 +245,7 @@ Namespace EpubValidation
                     ' do not compare them with what was actually read.
                     If expectedWordRubyCount > 0 Then
                         book.Warnings.Add(String.Format( _
-                                Global.App.Strings.StringTable.av(), _
+                                Global.App.Strings.StringTable.dT(), _
                                 expectedWordRubyCount))
                     End If
 
@@ -257,7 +257,7 @@ Namespace EpubValidation
 
                     If expectedWordFootnoteReferenceCount > 0 Then
                         book.Warnings.Add(String.Format( _
-                                Global.App.Strings.StringTable.aw(), _
+                                Global.App.Strings.StringTable.dU(), _
                                 expectedWordFootnoteReferenceCount))
                     End If
 
@@ -269,7 +269,7 @@ Namespace EpubValidation
 
                     If expectedHyperlinkCount > 0 Then
                         book.Warnings.Add(String.Format( _
-                                Global.App.Strings.StringTable.ax(), _
+                                Global.App.Strings.StringTable.dV(), _
                                 expectedHyperlinkCount))
                     End If
 
@@ -288,7 +288,7 @@ Namespace EpubValidation
             ' An archive that parsed but gave no paragraphs at all is rejected. This check runs
             ' after the archive is closed, so nothing is held open when the exception leaves.
             If book.Paragraphs.Count = 0 Then
-                Throw New InvalidDataException(Global.App.Strings.StringTable.ay())
+                Throw New InvalidDataException(Global.App.Strings.StringTable.dW())
             End If
 
             ' 先頭ページの段落数は最初の改ページで決め、改ページが読めない場合のみ見出し位置から推定する。
@@ -327,30 +327,30 @@ Namespace EpubValidation
 
         ''' <summary>
         ''' A paragraph counts as part of the Word TOC when it has a TOC heading level, when its
-        ''' normalized style id or style name equals StringTable.aZ() or StringTable.ac(), or when
+        ''' normalized style id or style name equals StringTable.aZ() or StringTable.dB(), or when
         ''' its trimmed text equals one of two fixed titles.
         ''' </summary>
         Private Shared Function IsTocParagraph(paragraphEl As XElement, styleMap As Dictionary(Of String, StyleDefinition)) As Boolean
             If paragraphEl Is Nothing Then Return False
             If GetParagraphTocHeadingLevel(paragraphEl, styleMap) > 0 Then Return True
             Dim pPr As XElement = paragraphEl.Element(WordMlNs + Global.App.Strings.StringTable.aA())
-            Dim rawStyleId As String = GetWordAttributeValue(If(pPr Is Nothing, Nothing, pPr.Element(WordMlNs + Global.App.Strings.StringTable.aa())), WordMlNs + Global.App.Strings.StringTable.aB())
+            Dim rawStyleId As String = GetWordAttributeValue(If(pPr Is Nothing, Nothing, pPr.Element(WordMlNs + Global.App.Strings.StringTable.dA())), WordMlNs + Global.App.Strings.StringTable.aB())
             Dim normalizedStyleId As String = NormalizeWordStyleKey(rawStyleId)
             ' Both sides pass through NormalizeWordStyleKey, so differences in letter case and in
             ' the characters it strips do not matter.
-            If normalizedStyleId = Global.App.Strings.StringTable.aZ() OrElse normalizedStyleId = Global.App.Strings.StringTable.ac() Then Return True
+            If normalizedStyleId = Global.App.Strings.StringTable.aZ() OrElse normalizedStyleId = Global.App.Strings.StringTable.dB() Then Return True
             If Not String.IsNullOrWhiteSpace(rawStyleId) Then
                 Dim styleInfo As StyleDefinition = Nothing
                 If styleMap.TryGetValue(rawStyleId, styleInfo) AndAlso styleInfo IsNot Nothing Then
                     Dim normalizedStyleName As String = NormalizeWordStyleKey(styleInfo.Name)
-                    If normalizedStyleName = Global.App.Strings.StringTable.aZ() OrElse normalizedStyleName = Global.App.Strings.StringTable.ac() Then Return True
+                    If normalizedStyleName = Global.App.Strings.StringTable.aZ() OrElse normalizedStyleName = Global.App.Strings.StringTable.dB() Then Return True
                 End If
             End If
-            ' This text check joins only the StringTable.z() text nodes, without tabs, and
+            ' This text check joins only the StringTable.hF() text nodes, without tabs, and
             ' compares the trimmed result exactly, so the paragraph must hold nothing but the
             ' title text.
-            Dim paragraphText As String = String.Concat(paragraphEl.Descendants(WordMlNs + Global.App.Strings.StringTable.z()).Select(Function(textEl As XElement) textEl.Value)).Trim()
-            Return paragraphText = Global.App.Strings.StringTable.aC() OrElse paragraphText = Global.App.Strings.StringTable.az()
+            Dim paragraphText As String = String.Concat(paragraphEl.Descendants(WordMlNs + Global.App.Strings.StringTable.hF()).Select(Function(textEl As XElement) textEl.Value)).Trim()
+            Return paragraphText = Global.App.Strings.StringTable.aC() OrElse paragraphText = Global.App.Strings.StringTable.dX()
         End Function
 
         ''' <summary>
@@ -361,7 +361,7 @@ Namespace EpubValidation
         Private Shared Function GetParagraphTocHeadingLevel(paragraphEl As XElement, styleMap As Dictionary(Of String, StyleDefinition)) As Integer
             If paragraphEl Is Nothing Then Return 0
             Dim pPr As XElement = paragraphEl.Element(WordMlNs + Global.App.Strings.StringTable.aA())
-            Dim styleId As String = GetWordAttributeValue(If(pPr Is Nothing, Nothing, pPr.Element(WordMlNs + Global.App.Strings.StringTable.aa())), WordMlNs + Global.App.Strings.StringTable.aB())
+            Dim styleId As String = GetWordAttributeValue(If(pPr Is Nothing, Nothing, pPr.Element(WordMlNs + Global.App.Strings.StringTable.dA())), WordMlNs + Global.App.Strings.StringTable.aB())
             Dim headingLevel As Integer = GetHeadingLevelFromStyle(NormalizeWordStyleKey(styleId))
             If headingLevel > 0 Then Return headingLevel
             If Not String.IsNullOrWhiteSpace(styleId) Then
@@ -396,9 +396,9 @@ Namespace EpubValidation
         Private Shared Function ExtractParagraphText(paragraphEl As XElement) As String
             Dim builder As New StringBuilder()
             For Each descendantEl As XElement In paragraphEl.Descendants()
-                If descendantEl.Name = WordMlNs + Global.App.Strings.StringTable.z() Then
+                If descendantEl.Name = WordMlNs + Global.App.Strings.StringTable.hF() Then
                     builder.Append(descendantEl.Value)
-                ElseIf descendantEl.Name = WordMlNs + Global.App.Strings.StringTable.Ba() Then
+                ElseIf descendantEl.Name = WordMlNs + Global.App.Strings.StringTable.dY() Then
                     builder.Append(ControlChars.Tab)
                 End If
             Next
@@ -412,24 +412,24 @@ Namespace EpubValidation
         End Function
 
         ''' <summary>
-        ''' The first non-blank Bb() attribute on a StringTable.ar() element wins outright.
-        ''' Otherwise, field text from StringTable.[as]() elements and Bc() attribute values from
+        ''' The first non-blank Bb() attribute on a StringTable.dQ() element wins outright.
+        ''' Otherwise, field text from StringTable.hH() elements and Bc() attribute values from
         ''' StringTable.aS() elements are joined, each preceded by StringTable.BC(), and searched
         ''' once with the BD() pattern.
         ''' </summary>
         Private Shared Function ReadJumpTargetBookmark(paragraphEl As XElement) As String
-            For Each fieldEl As XElement In paragraphEl.Descendants(WordMlNs + Global.App.Strings.StringTable.ar())
-                Dim anchor As String = GetWordAttributeValue(fieldEl, WordMlNs + Global.App.Strings.StringTable.Bb())
+            For Each fieldEl As XElement In paragraphEl.Descendants(WordMlNs + Global.App.Strings.StringTable.dQ())
+                Dim anchor As String = GetWordAttributeValue(fieldEl, WordMlNs + Global.App.Strings.StringTable.eB())
                 If Not String.IsNullOrWhiteSpace(anchor) Then Return anchor.Trim()
             Next
             ' The whole match value is returned, not a capture group, so the BD() pattern itself
             ' decides exactly which characters make up the bookmark.
             Dim instructionText As New StringBuilder()
-            For Each hyperlinkEl As XElement In paragraphEl.Descendants(WordMlNs + Global.App.Strings.StringTable.[as]())
+            For Each hyperlinkEl As XElement In paragraphEl.Descendants(WordMlNs + Global.App.Strings.StringTable.hH())
                 instructionText.Append(Global.App.Strings.StringTable.BC()).Append(hyperlinkEl.Value)
             Next
             For Each hyperlinkEl As XElement In paragraphEl.Descendants(WordMlNs + Global.App.Strings.StringTable.aS())
-                instructionText.Append(Global.App.Strings.StringTable.BC()).Append(GetWordAttributeValue(hyperlinkEl, WordMlNs + Global.App.Strings.StringTable.Bc()))
+                instructionText.Append(Global.App.Strings.StringTable.BC()).Append(GetWordAttributeValue(hyperlinkEl, WordMlNs + Global.App.Strings.StringTable.eE()))
             Next
             Dim bookmarkMatch As Match = Regex.Match(instructionText.ToString(), Global.App.Strings.StringTable.BD(), RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
             If bookmarkMatch.Success Then Return bookmarkMatch.Value
@@ -448,19 +448,19 @@ Namespace EpubValidation
             Using stream As Stream = relEntry.Open()
                 relDoc = XDocument.Load(stream)
             End Using
-            For Each relationshipEl As XElement In relDoc.Descendants(PackageRelationshipsNs + Global.App.Strings.StringTable.Bd())
+            For Each relationshipEl As XElement In relDoc.Descendants(PackageRelationshipsNs + Global.App.Strings.StringTable.eH())
                 Dim relationshipType As String = _
                     If(relationshipEl.Attribute(Global.App.Strings.StringTable.BE()) Is Nothing, String.Empty, _
                        relationshipEl.Attribute(Global.App.Strings.StringTable.BE()).Value)
-                ' Only relationships whose type ends with StringTable.Be() are kept; any other
+                ' Only relationships whose type ends with StringTable.eK() are kept; any other
                 ' type is ignored here.
-                If relationshipType.EndsWith(Global.App.Strings.StringTable.Be(), StringComparison.OrdinalIgnoreCase) Then
+                If relationshipType.EndsWith(Global.App.Strings.StringTable.eK(), StringComparison.OrdinalIgnoreCase) Then
                     Dim relationshipId As String = _
                         If(relationshipEl.Attribute(Global.App.Strings.StringTable.BF()) Is Nothing, String.Empty, _
                            relationshipEl.Attribute(Global.App.Strings.StringTable.BF()).Value)
                     Dim target As String = _
-                        If(relationshipEl.Attribute(Global.App.Strings.StringTable.Bf()) Is Nothing, String.Empty, _
-                           relationshipEl.Attribute(Global.App.Strings.StringTable.Bf()).Value)
+                        If(relationshipEl.Attribute(Global.App.Strings.StringTable.eN()) Is Nothing, String.Empty, _
+                           relationshipEl.Attribute(Global.App.Strings.StringTable.eN()).Value)
                     If Not String.IsNullOrWhiteSpace(relationshipId) AndAlso Not String.IsNullOrWhiteSpace(target) Then
                         ' Ids or targets that are blank are skipped. A repeated id overwrites the
                         ' earlier target, and ids compare case-insensitively because of the
@@ -474,7 +474,7 @@ Namespace EpubValidation
 
         ''' <summary>
         ''' Sets HyperlinkAnchor and/or HyperlinkTarget on a run from the nearest enclosing link
-        ''' element. An enclosing StringTable.ar() element always takes priority; the instruction
+        ''' element. An enclosing StringTable.dQ() element always takes priority; the instruction
         ''' text of a StringTable.aS() element is consulted only for runs that have no such
         ''' ancestor.
         ''' </summary>
@@ -483,9 +483,9 @@ Namespace EpubValidation
             ' FirstOrDefault on Ancestors picks the innermost enclosing element. An inline Bb()
             ' value becomes the anchor, and a relationship id found in hyperlinkTargetMap becomes
             ' the target, so one run can end up with both.
-            Dim fieldEl As XElement = runEl.Ancestors(WordMlNs + Global.App.Strings.StringTable.ar()).FirstOrDefault()
+            Dim fieldEl As XElement = runEl.Ancestors(WordMlNs + Global.App.Strings.StringTable.dQ()).FirstOrDefault()
             If fieldEl IsNot Nothing Then
-                Dim inlineFieldTarget As String = GetWordAttributeValue(fieldEl, WordMlNs + Global.App.Strings.StringTable.Bb())
+                Dim inlineFieldTarget As String = GetWordAttributeValue(fieldEl, WordMlNs + Global.App.Strings.StringTable.eB())
                 If Not String.IsNullOrWhiteSpace(inlineFieldTarget) Then _
                     run.HyperlinkAnchor = inlineFieldTarget.Trim()
                 Dim relationshipHyperlinkTarget As String = _
@@ -498,7 +498,7 @@ Namespace EpubValidation
                         Return
                     End If
                 End If
-                ' Once inside a StringTable.ar() element, the method returns here even when
+                ' Once inside a StringTable.dQ() element, the method returns here even when
                 ' neither value was found. An unresolved relationship id therefore leaves the run
                 ' without a target instead of falling through to instruction parsing.
                 Return
@@ -509,11 +509,11 @@ Namespace EpubValidation
             ' instruction can provide either one, both or neither.
             Dim hyperlinkEl As XElement = runEl.Ancestors(WordMlNs + Global.App.Strings.StringTable.aS()).FirstOrDefault()
             If hyperlinkEl Is Nothing Then Return
-            Dim instructionText As String = GetWordAttributeValue(hyperlinkEl, WordMlNs + Global.App.Strings.StringTable.Bc())
+            Dim instructionText As String = GetWordAttributeValue(hyperlinkEl, WordMlNs + Global.App.Strings.StringTable.eE())
             If String.IsNullOrWhiteSpace(instructionText) Then Return
             Dim targetMatch As Match = Regex.Match( _
                 instructionText, _
-                Global.App.Strings.StringTable.Bg(), _
+                Global.App.Strings.StringTable.eQ(), _
                 RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
             If targetMatch.Success Then run.HyperlinkTarget = targetMatch.Groups(1).Value.Trim()
             Dim anchorMatch As Match = Regex.Match( _
@@ -551,11 +551,11 @@ Namespace EpubValidation
                    WordMlNs + Global.App.Strings.StringTable.aL())
 
             For Each noteEl As XElement In notesDoc.Root.Elements(qualifiedNoteElementName)
-                Dim noteType As String = GetWordAttributeValue(noteEl, WordMlNs + Global.App.Strings.StringTable.Bh())
-                ' Notes whose type attribute equals StringTable.BI() or StringTable.Bi() are
+                Dim noteType As String = GetWordAttributeValue(noteEl, WordMlNs + Global.App.Strings.StringTable.eT())
+                ' Notes whose type attribute equals StringTable.BI() or StringTable.eW() are
                 ' skipped, as are notes with no id.
                 If noteType.Equals(Global.App.Strings.StringTable.BI(), StringComparison.OrdinalIgnoreCase) _
-                    OrElse noteType.Equals(Global.App.Strings.StringTable.Bi(), StringComparison.OrdinalIgnoreCase) Then Continue For
+                    OrElse noteType.Equals(Global.App.Strings.StringTable.eW(), StringComparison.OrdinalIgnoreCase) Then Continue For
                 Dim noteId As String = GetWordAttributeValue(noteEl, WordMlNs + Global.App.Strings.StringTable.BG())
                 If String.IsNullOrWhiteSpace(noteId) Then Continue For
                 Dim numericNoteId As Integer
@@ -671,15 +671,15 @@ Namespace EpubValidation
             ' relationships therefore leave no gaps: if the second of three image relationships
             ' has an unsupported extension, the other two get sequence values 1 and 2.
             Dim sequence As Integer = 1
-            For Each rel As XElement In relDoc.Descendants(PackageRelationshipsNs + Global.App.Strings.StringTable.Bd())
+            For Each rel As XElement In relDoc.Descendants(PackageRelationshipsNs + Global.App.Strings.StringTable.eH())
                 Dim relationshipType As String = If(rel.Attribute(Global.App.Strings.StringTable.BE()) Is Nothing, String.Empty, rel.Attribute(Global.App.Strings.StringTable.BE()).Value)
-                If Not relationshipType.EndsWith(Global.App.Strings.StringTable.Bj(), StringComparison.OrdinalIgnoreCase) Then Continue For
+                If Not relationshipType.EndsWith(Global.App.Strings.StringTable.eZ(), StringComparison.OrdinalIgnoreCase) Then Continue For
                 Dim targetMode As String = If(rel.Attribute(Global.App.Strings.StringTable.BK()) Is Nothing, String.Empty, rel.Attribute(Global.App.Strings.StringTable.BK()).Value)
-                ' Relationships whose TargetMode attribute equals StringTable.Bk() are skipped,
+                ' Relationships whose TargetMode attribute equals StringTable.fC() are skipped,
                 ' because their target is not looked up as an archive entry.
-                If targetMode.Equals(Global.App.Strings.StringTable.Bk(), StringComparison.OrdinalIgnoreCase) Then Continue For
+                If targetMode.Equals(Global.App.Strings.StringTable.fC(), StringComparison.OrdinalIgnoreCase) Then Continue For
                 Dim relationshipId As String = If(rel.Attribute(Global.App.Strings.StringTable.BF()) Is Nothing, String.Empty, rel.Attribute(Global.App.Strings.StringTable.BF()).Value)
-                Dim target As String = If(rel.Attribute(Global.App.Strings.StringTable.Bf()) Is Nothing, String.Empty, rel.Attribute(Global.App.Strings.StringTable.Bf()).Value)
+                Dim target As String = If(rel.Attribute(Global.App.Strings.StringTable.eN()) Is Nothing, String.Empty, rel.Attribute(Global.App.Strings.StringTable.eN()).Value)
                 If String.IsNullOrWhiteSpace(relationshipId) OrElse String.IsNullOrWhiteSpace(target) Then Continue For
                 ' The target is prefixed with StringTable.BL() and normalized by NormalizeZipPath
                 ' so that a relative target becomes an entry path in the archive. A target with no
@@ -691,33 +691,33 @@ Namespace EpubValidation
                 ' image is rejected before any of its bytes are read.
                 If imageEntry.Length > MaxEmbeddedImageByteLength Then
                     If warnings IsNot Nothing Then
-                        warnings.Add(Global.App.Strings.StringTable.Bl() + System.IO.Path.GetFileName(entryPath) + Global.App.Strings.StringTable.BM())
+                        warnings.Add(Global.App.Strings.StringTable.fF() + System.IO.Path.GetFileName(entryPath) + Global.App.Strings.StringTable.BM())
                     End If
                     Continue For
                 End If
-                ' Only two media types are produced: StringTable.Bm() maps to BN(), and Bn() or
+                ' Only two media types are produced: StringTable.fI() maps to BN(), and Bn() or
                 ' BO() map to Bo(). Any other extension is skipped without a warning, so such
                 ' images are later reported only through the image-count warning.
                 Dim extension As String = System.IO.Path.GetExtension(entryPath).ToLowerInvariant()
                 Dim mediaType As String
-                If extension = Global.App.Strings.StringTable.Bm() Then
+                If extension = Global.App.Strings.StringTable.fI() Then
                     mediaType = Global.App.Strings.StringTable.BN()
-                ElseIf extension = Global.App.Strings.StringTable.Bn() OrElse extension = Global.App.Strings.StringTable.BO() Then
-                    mediaType = Global.App.Strings.StringTable.Bo()
+                ElseIf extension = Global.App.Strings.StringTable.fL() OrElse extension = Global.App.Strings.StringTable.BO() Then
+                    mediaType = Global.App.Strings.StringTable.fO()
                 Else
                     Continue For
                 End If
                 ' A BO() extension is renamed to Bn() in the output file name, so both spellings
                 ' give the same extension.
                 Dim normalizedFileExtension As String = If(extension = Global.App.Strings.StringTable.BO(), _
-                                                            Global.App.Strings.StringTable.Bn(), _
+                                                            Global.App.Strings.StringTable.fL(), _
                                                             extension)
                 Dim image As New DocxImage()
                 image.RelationshipId = relationshipId
                 ' EpubId is the BP() prefix followed by the sequence formatted with the Bp()
                 ' format string, and FileName is that id plus the normalized extension. Because
                 ' the sequence is shared, file names never collide within one book.
-                image.EpubId = Global.App.Strings.StringTable.BP() + sequence.ToString(Global.App.Strings.StringTable.Bp(), _
+                image.EpubId = Global.App.Strings.StringTable.BP() + sequence.ToString(Global.App.Strings.StringTable.fR(), _
                                                         CultureInfo.InvariantCulture)
                 image.FileName = image.EpubId + normalizedFileExtension
                 image.MediaType = mediaType
@@ -735,7 +735,7 @@ Namespace EpubValidation
                     sequence += 1
                 Catch ex As Exception
                     If warnings IsNot Nothing Then
-                        warnings.Add(Global.App.Strings.StringTable.Bl() + System.IO.Path.GetFileName(entryPath) + Global.App.Strings.StringTable.BQ() + ex.Message)
+                        warnings.Add(Global.App.Strings.StringTable.fF() + System.IO.Path.GetFileName(entryPath) + Global.App.Strings.StringTable.BQ() + ex.Message)
                     End If
                 End Try
             Next
@@ -748,7 +748,7 @@ Namespace EpubValidation
         ''' </summary>
         Private Shared Function ResolveEmbeddedImage(drawingEl As XElement, images As Dictionary(Of String, DocxImage)) As DocxRun
             If drawingEl Is Nothing OrElse images Is Nothing Then Return Nothing
-            Dim blipEl As XElement = drawingEl.Descendants(DrawingNs + Global.App.Strings.StringTable.Bq()).FirstOrDefault()
+            Dim blipEl As XElement = drawingEl.Descendants(DrawingNs + Global.App.Strings.StringTable.fU()).FirstOrDefault()
             If blipEl Is Nothing Then Return Nothing
             Dim relationshipId As String = GetWordAttributeValue(blipEl, RelationshipsNs + Global.App.Strings.StringTable.BR())
             If String.IsNullOrWhiteSpace(relationshipId) Then Return Nothing
@@ -764,7 +764,7 @@ Namespace EpubValidation
                 .MediaType = docImage.MediaType,
                 .Data = docImage.Data
             }
-            Dim docPrEl As XElement = drawingEl.Descendants(WpDrawingNs + Global.App.Strings.StringTable.Br()).FirstOrDefault()
+            Dim docPrEl As XElement = drawingEl.Descendants(WpDrawingNs + Global.App.Strings.StringTable.fX()).FirstOrDefault()
             If docPrEl IsNot Nothing Then
                 ' Alt text prefers a non-blank BS() attribute and falls back to the aG()
                 ' attribute; the value is trimmed. With neither present, AltText keeps its
@@ -779,13 +779,13 @@ Namespace EpubValidation
             End If
             ' Width and height are parsed as Long and stored without unit conversion. A missing or
             ' unparsable value leaves that property at its default.
-            Dim extentEl As XElement = drawingEl.Descendants(WpDrawingNs + Global.App.Strings.StringTable.Bs()).FirstOrDefault()
+            Dim extentEl As XElement = drawingEl.Descendants(WpDrawingNs + Global.App.Strings.StringTable.gA()).FirstOrDefault()
             If extentEl IsNot Nothing Then
                 Dim widthValue As Long
                 If Long.TryParse(If(extentEl.Attribute(Global.App.Strings.StringTable.BT()) Is Nothing, String.Empty, extentEl.Attribute(Global.App.Strings.StringTable.BT()).Value), widthValue) Then _
                     imageCopy.WidthEmu = widthValue
                 Dim heightValue As Long
-                If Long.TryParse(If(extentEl.Attribute(Global.App.Strings.StringTable.Bt()) Is Nothing, String.Empty, extentEl.Attribute(Global.App.Strings.StringTable.Bt()).Value), heightValue) Then _
+                If Long.TryParse(If(extentEl.Attribute(Global.App.Strings.StringTable.gD()) Is Nothing, String.Empty, extentEl.Attribute(Global.App.Strings.StringTable.gD()).Value), heightValue) Then _
                     imageCopy.HeightEmu = heightValue
             End If
             Return New DocxRun() With {.Image = imageCopy}
@@ -801,8 +801,7 @@ Namespace EpubValidation
             If String.IsNullOrWhiteSpace(path) Then Return String.Empty
 
             Dim segments As New List(Of String)()
-            For Each segment As String In path.Replace(Global.App.Strings.StringTable.BU(), Global.App.Strings.StringTable.Bu(),
-                StringComparison.Ordinal).Split("/"c)
+            For Each segment As String In path.Replace(Global.App.Strings.StringTable.BU(), Global.App.Strings.StringTable.gG()).Split("/"c)
                 If segment.Length = 0 OrElse segment = Global.App.Strings.StringTable.F() Then Continue For
                 If segment = Global.App.Strings.StringTable.BV() Then
                     If segments.Count > 0 Then segments.RemoveAt(segments.Count - 1)
@@ -810,7 +809,7 @@ Namespace EpubValidation
                     segments.Add(segment)
                 End If
             Next
-            Return String.Join(Global.App.Strings.StringTable.Bu(), segments)
+            Return String.Join(Global.App.Strings.StringTable.gG(), segments)
         End Function
 
         ''' <summary>
@@ -820,34 +819,34 @@ Namespace EpubValidation
         Private Shared Function ReadPageLayout(bodyEl As XElement) As WordPageLayout
             Dim layout As New WordPageLayout()
             '段落内の既定用紙設定に引きずられないよう、まず body の直接子である sectPr を採用する。
-            Dim sectionProperties As XElement = bodyEl.Element(WordMlNs + Global.App.Strings.StringTable.Bv())
+            Dim sectionProperties As XElement = bodyEl.Element(WordMlNs + Global.App.Strings.StringTable.gJ())
             ' The fallback takes the last matching descendant, so a document without a direct
             ' body-level element uses the section properties that appear last.
             If sectionProperties Is Nothing Then
-                sectionProperties = bodyEl.Descendants(WordMlNs + Global.App.Strings.StringTable.Bv()).LastOrDefault()
+                sectionProperties = bodyEl.Descendants(WordMlNs + Global.App.Strings.StringTable.gJ()).LastOrDefault()
             End If
             If sectionProperties Is Nothing Then Return layout
 
             Dim pageSizeElement As XElement = sectionProperties.Element(WordMlNs + Global.App.Strings.StringTable.BW())
-            Dim pageMarginElement As XElement = sectionProperties.Element(WordMlNs + Global.App.Strings.StringTable.Bw())
+            Dim pageMarginElement As XElement = sectionProperties.Element(WordMlNs + Global.App.Strings.StringTable.gM())
 
             ' Width and height must be positive; "0" or a non-number keeps the default. Values
             ' stay integers in the units stored in the file.
             layout.WidthTwips = ParsePositiveInteger( _
                 GetWordAttributeValue(pageSizeElement, WordMlNs + Global.App.Strings.StringTable.BX()), layout.WidthTwips)
             layout.HeightTwips = ParsePositiveInteger( _
-                GetWordAttributeValue(pageSizeElement, WordMlNs + Global.App.Strings.StringTable.Bx()), layout.HeightTwips)
+                GetWordAttributeValue(pageSizeElement, WordMlNs + Global.App.Strings.StringTable.gP()), layout.HeightTwips)
 
             ' Margins accept zero but reject negative values, which keep the default instead of
             ' producing a negative margin.
             layout.MarginTopTwips = ParseNonNegativeInteger( _
                 GetWordAttributeValue(pageMarginElement, WordMlNs + Global.App.Strings.StringTable.BY()), layout.MarginTopTwips)
             layout.MarginBottomTwips = ParseNonNegativeInteger( _
-                GetWordAttributeValue(pageMarginElement, WordMlNs + Global.App.Strings.StringTable.By()), layout.MarginBottomTwips)
+                GetWordAttributeValue(pageMarginElement, WordMlNs + Global.App.Strings.StringTable.gS()), layout.MarginBottomTwips)
             layout.MarginLeftTwips = ParseNonNegativeInteger( _
                 GetWordAttributeValue(pageMarginElement, WordMlNs + Global.App.Strings.StringTable.BZ()), layout.MarginLeftTwips)
             layout.MarginRightTwips = ParseNonNegativeInteger( _
-                GetWordAttributeValue(pageMarginElement, WordMlNs + Global.App.Strings.StringTable.Bz()), layout.MarginRightTwips)
+                GetWordAttributeValue(pageMarginElement, WordMlNs + Global.App.Strings.StringTable.gV()), layout.MarginRightTwips)
 
             Return layout
         End Function
@@ -859,22 +858,22 @@ Namespace EpubValidation
         ''' </summary>
         Private Shared Function LoadParagraphStyleMap(archive As ZipArchive) As Dictionary(Of String, StyleDefinition)
             Dim styles As New Dictionary(Of String, StyleDefinition)(StringComparer.OrdinalIgnoreCase)
-            Dim stylesEntry As ZipArchiveEntry = archive.GetEntry(Global.App.Strings.StringTable.bA())
+            Dim stylesEntry As ZipArchiveEntry = archive.GetEntry(Global.App.Strings.StringTable.dZ())
             If stylesEntry Is Nothing Then Return styles
 
             Using stream As Stream = stylesEntry.Open()
                 Dim doc As XDocument = XDocument.Load(stream)
-                For Each styleEl As XElement In doc.Descendants(WordMlNs + Global.App.Strings.StringTable.ba())
-                    Dim styleId As String = GetWordAttributeValue(styleEl, WordMlNs + Global.App.Strings.StringTable.bB())
+                For Each styleEl As XElement In doc.Descendants(WordMlNs + Global.App.Strings.StringTable.eA())
+                    Dim styleId As String = GetWordAttributeValue(styleEl, WordMlNs + Global.App.Strings.StringTable.eC())
                     If String.IsNullOrWhiteSpace(styleId) Then Continue For
 
                     Dim styleInfo As New StyleDefinition()
                     styleInfo.StyleId = styleId
-                    styleInfo.Name = GetWordAttributeValue(styleEl.Element(WordMlNs + Global.App.Strings.StringTable.bb()), WordMlNs + Global.App.Strings.StringTable.aB())
-                    styleInfo.BasedOn = GetWordAttributeValue(styleEl.Element(WordMlNs + Global.App.Strings.StringTable.bC()), WordMlNs + Global.App.Strings.StringTable.aB())
+                    styleInfo.Name = GetWordAttributeValue(styleEl.Element(WordMlNs + Global.App.Strings.StringTable.eD()), WordMlNs + Global.App.Strings.StringTable.aB())
+                    styleInfo.BasedOn = GetWordAttributeValue(styleEl.Element(WordMlNs + Global.App.Strings.StringTable.eF()), WordMlNs + Global.App.Strings.StringTable.aB())
 
                     ApplyStyleParagraphProperties(styleEl.Element(WordMlNs + Global.App.Strings.StringTable.aA()), styleInfo)
-                    ApplyStyleRunProperties(styleEl.Element(WordMlNs + Global.App.Strings.StringTable.bc()), styleInfo)
+                    ApplyStyleRunProperties(styleEl.Element(WordMlNs + Global.App.Strings.StringTable.eG()), styleInfo)
                     styles(styleId) = styleInfo
                 Next
             End Using
@@ -955,28 +954,28 @@ Namespace EpubValidation
             If pPr Is Nothing Then Return
 
             Dim outlineLevel As Integer
-            If Integer.TryParse(GetWordAttributeValue(pPr.Element(WordMlNs + Global.App.Strings.StringTable.bD()), WordMlNs + Global.App.Strings.StringTable.aB()), outlineLevel) Then
+            If Integer.TryParse(GetWordAttributeValue(pPr.Element(WordMlNs + Global.App.Strings.StringTable.eI()), WordMlNs + Global.App.Strings.StringTable.aB()), outlineLevel) Then
                 styleInfo.OutlineLevel = outlineLevel
             End If
 
-            styleInfo.Alignment = ConvertAlignment(GetWordAttributeValue(pPr.Element(WordMlNs + Global.App.Strings.StringTable.bd()), WordMlNs + Global.App.Strings.StringTable.aB()))
+            styleInfo.Alignment = ConvertAlignment(GetWordAttributeValue(pPr.Element(WordMlNs + Global.App.Strings.StringTable.eJ()), WordMlNs + Global.App.Strings.StringTable.aB()))
 
-            Dim spacingElement As XElement = pPr.Element(WordMlNs + Global.App.Strings.StringTable.bE())
+            Dim spacingElement As XElement = pPr.Element(WordMlNs + Global.App.Strings.StringTable.eL())
             ' For example, a spacing-before of 240 twips becomes 12 points.
-            styleInfo.SpacingBeforePoints = ReadTwipAttribute(spacingElement, WordMlNs + Global.App.Strings.StringTable.be())
-            styleInfo.SpacingAfterPoints = ReadTwipAttribute(spacingElement, WordMlNs + Global.App.Strings.StringTable.bF())
+            styleInfo.SpacingBeforePoints = ReadTwipAttribute(spacingElement, WordMlNs + Global.App.Strings.StringTable.eM())
+            styleInfo.SpacingAfterPoints = ReadTwipAttribute(spacingElement, WordMlNs + Global.App.Strings.StringTable.eO())
 
-            Dim indentElement As XElement = pPr.Element(WordMlNs + Global.App.Strings.StringTable.bf())
+            Dim indentElement As XElement = pPr.Element(WordMlNs + Global.App.Strings.StringTable.eP())
             styleInfo.LeftIndentPoints = ReadTwipAttribute(indentElement, WordMlNs + Global.App.Strings.StringTable.BZ())
-            If Not styleInfo.LeftIndentPoints.HasValue Then styleInfo.LeftIndentPoints = ReadTwipAttribute(indentElement, WordMlNs + Global.App.Strings.StringTable.bG())
-            styleInfo.RightIndentPoints = ReadTwipAttribute(indentElement, WordMlNs + Global.App.Strings.StringTable.Bz())
-            If Not styleInfo.RightIndentPoints.HasValue Then styleInfo.RightIndentPoints = ReadTwipAttribute(indentElement, WordMlNs + Global.App.Strings.StringTable.bg())
+            If Not styleInfo.LeftIndentPoints.HasValue Then styleInfo.LeftIndentPoints = ReadTwipAttribute(indentElement, WordMlNs + Global.App.Strings.StringTable.eR())
+            styleInfo.RightIndentPoints = ReadTwipAttribute(indentElement, WordMlNs + Global.App.Strings.StringTable.gV())
+            If Not styleInfo.RightIndentPoints.HasValue Then styleInfo.RightIndentPoints = ReadTwipAttribute(indentElement, WordMlNs + Global.App.Strings.StringTable.eS())
 
-            styleInfo.FirstLineIndentPoints = ReadTwipAttribute(indentElement, WordMlNs + Global.App.Strings.StringTable.bH())
+            styleInfo.FirstLineIndentPoints = ReadTwipAttribute(indentElement, WordMlNs + Global.App.Strings.StringTable.eU())
             ' A hanging indent replaces any first-line indent with its negative: 360 twips hanging
             ' becomes a first-line indent of -18 points, even if a first-line value was also
             ' given.
-            Dim styleHangingIndentPoints As Single? = ReadTwipAttribute(indentElement, WordMlNs + Global.App.Strings.StringTable.bh())
+            Dim styleHangingIndentPoints As Single? = ReadTwipAttribute(indentElement, WordMlNs + Global.App.Strings.StringTable.eV())
             If styleHangingIndentPoints.HasValue Then
                 styleInfo.FirstLineIndentPoints = -styleHangingIndentPoints.Value
             End If
@@ -989,11 +988,11 @@ Namespace EpubValidation
         Private Shared Sub ApplyStyleRunProperties(rPr As XElement, styleInfo As StyleDefinition)
             If rPr Is Nothing Then Return
 
-            styleInfo.FontSizePoints = ReadFontSize(rPr.Element(WordMlNs + Global.App.Strings.StringTable.bI()))
-            styleInfo.FontName = ReadFontName(rPr.Element(WordMlNs + Global.App.Strings.StringTable.bi()))
-            styleInfo.Bold = ReadBooleanProperty(rPr.Element(WordMlNs + Global.App.Strings.StringTable.bJ()))
-            styleInfo.Italic = ReadBooleanProperty(rPr.Element(WordMlNs + Global.App.Strings.StringTable.bj()))
-            styleInfo.Underline = ReadUnderlineProperty(rPr.Element(WordMlNs + Global.App.Strings.StringTable.bK()))
+            styleInfo.FontSizePoints = ReadFontSize(rPr.Element(WordMlNs + Global.App.Strings.StringTable.eX()))
+            styleInfo.FontName = ReadFontName(rPr.Element(WordMlNs + Global.App.Strings.StringTable.eY()))
+            styleInfo.Bold = ReadBooleanProperty(rPr.Element(WordMlNs + Global.App.Strings.StringTable.fA()))
+            styleInfo.Italic = ReadBooleanProperty(rPr.Element(WordMlNs + Global.App.Strings.StringTable.fB()))
+            styleInfo.Underline = ReadUnderlineProperty(rPr.Element(WordMlNs + Global.App.Strings.StringTable.fD()))
         End Sub
 
         ''' <summary>
@@ -1006,7 +1005,7 @@ Namespace EpubValidation
             Dim paragraph As New DocxParagraph()
 
             Dim pPr As XElement = paragraphEl.Element(WordMlNs + Global.App.Strings.StringTable.aA())
-            Dim styleId As String = GetWordAttributeValue(If(pPr Is Nothing, Nothing, pPr.Element(WordMlNs + Global.App.Strings.StringTable.aa())), WordMlNs + Global.App.Strings.StringTable.aB())
+            Dim styleId As String = GetWordAttributeValue(If(pPr Is Nothing, Nothing, pPr.Element(WordMlNs + Global.App.Strings.StringTable.dA())), WordMlNs + Global.App.Strings.StringTable.aB())
             Dim styleInfo As StyleDefinition = Nothing
             If Not String.IsNullOrWhiteSpace(styleId) Then
                 styleMap.TryGetValue(styleId, styleInfo)
@@ -1036,15 +1035,15 @@ Namespace EpubValidation
             ' boundary.
             paragraph.HeadingLevel = GetHeadingLevel(styleId, pPr, styleMap)
             paragraph.IsHeading1 = paragraph.HeadingLevel = 1
-            paragraph.PageBreakBefore = pPr IsNot Nothing AndAlso pPr.Element(WordMlNs + Global.App.Strings.StringTable.bk()) IsNot Nothing
+            paragraph.PageBreakBefore = pPr IsNot Nothing AndAlso pPr.Element(WordMlNs + Global.App.Strings.StringTable.fE()) IsNot Nothing
             paragraph.PageBreakAfter = ContainsPageBreak(paragraphEl)
 
             ' Bookmark names are kept once each, compared case-insensitively. Blank names and the
-            ' name equal to StringTable.bl() are skipped.
-            For Each bookmarkEl As XElement In paragraphEl.Descendants(WordMlNs + Global.App.Strings.StringTable.bL())
-                Dim bookmarkName As String = GetWordAttributeValue(bookmarkEl, WordMlNs + Global.App.Strings.StringTable.bb())
+            ' name equal to StringTable.fH() are skipped.
+            For Each bookmarkEl As XElement In paragraphEl.Descendants(WordMlNs + Global.App.Strings.StringTable.fG())
+                Dim bookmarkName As String = GetWordAttributeValue(bookmarkEl, WordMlNs + Global.App.Strings.StringTable.eD())
                 If Not String.IsNullOrWhiteSpace(bookmarkName) AndAlso _
-                    Not bookmarkName.Equals(Global.App.Strings.StringTable.bl(), StringComparison.OrdinalIgnoreCase) AndAlso _
+                    Not bookmarkName.Equals(Global.App.Strings.StringTable.fH(), StringComparison.OrdinalIgnoreCase) AndAlso _
                     Not paragraph.BookmarkNames.Any(Function(name As String) _
                         name.Equals(bookmarkName, StringComparison.OrdinalIgnoreCase)) Then
                     paragraph.BookmarkNames.Add(bookmarkName)
@@ -1053,22 +1052,22 @@ Namespace EpubValidation
 
             ' Direct alignment replaces the style's alignment only when ConvertAlignment
             ' recognizes it. An unknown value becomes empty and leaves the style value in place.
-            Dim alignment As String = ConvertAlignment(GetWordAttributeValue(If(pPr Is Nothing, Nothing, pPr.Element(WordMlNs + Global.App.Strings.StringTable.bd())), WordMlNs + Global.App.Strings.StringTable.aB()))
+            Dim alignment As String = ConvertAlignment(GetWordAttributeValue(If(pPr Is Nothing, Nothing, pPr.Element(WordMlNs + Global.App.Strings.StringTable.eJ())), WordMlNs + Global.App.Strings.StringTable.aB()))
             If Not String.IsNullOrWhiteSpace(alignment) Then paragraph.Alignment = alignment
 
-            Dim spacingElement As XElement = If(pPr Is Nothing, Nothing, pPr.Element(WordMlNs + Global.App.Strings.StringTable.bE()))
-            Dim paragraphSpacingBeforePoints As Single? = ReadTwipAttribute(spacingElement, WordMlNs + Global.App.Strings.StringTable.be())
-            Dim paragraphSpacingAfterPoints As Single? = ReadTwipAttribute(spacingElement, WordMlNs + Global.App.Strings.StringTable.bF())
+            Dim spacingElement As XElement = If(pPr Is Nothing, Nothing, pPr.Element(WordMlNs + Global.App.Strings.StringTable.eL()))
+            Dim paragraphSpacingBeforePoints As Single? = ReadTwipAttribute(spacingElement, WordMlNs + Global.App.Strings.StringTable.eM())
+            Dim paragraphSpacingAfterPoints As Single? = ReadTwipAttribute(spacingElement, WordMlNs + Global.App.Strings.StringTable.eO())
             If paragraphSpacingBeforePoints.HasValue Then paragraph.SpacingBeforePoints = paragraphSpacingBeforePoints.Value
             If paragraphSpacingAfterPoints.HasValue Then paragraph.SpacingAfterPoints = paragraphSpacingAfterPoints.Value
 
-            Dim indentElement As XElement = If(pPr Is Nothing, Nothing, pPr.Element(WordMlNs + Global.App.Strings.StringTable.bf()))
+            Dim indentElement As XElement = If(pPr Is Nothing, Nothing, pPr.Element(WordMlNs + Global.App.Strings.StringTable.eP()))
             Dim paragraphLeftIndentPoints As Single? = ReadTwipAttribute(indentElement, WordMlNs + Global.App.Strings.StringTable.BZ())
-            If Not paragraphLeftIndentPoints.HasValue Then paragraphLeftIndentPoints = ReadTwipAttribute(indentElement, WordMlNs + Global.App.Strings.StringTable.bG())
-            Dim paragraphRightIndentPoints As Single? = ReadTwipAttribute(indentElement, WordMlNs + Global.App.Strings.StringTable.Bz())
-            If Not paragraphRightIndentPoints.HasValue Then paragraphRightIndentPoints = ReadTwipAttribute(indentElement, WordMlNs + Global.App.Strings.StringTable.bg())
-            Dim paragraphFirstLineIndentPoints As Single? = ReadTwipAttribute(indentElement, WordMlNs + Global.App.Strings.StringTable.bH())
-            Dim paragraphHangingIndentPoints As Single? = ReadTwipAttribute(indentElement, WordMlNs + Global.App.Strings.StringTable.bh())
+            If Not paragraphLeftIndentPoints.HasValue Then paragraphLeftIndentPoints = ReadTwipAttribute(indentElement, WordMlNs + Global.App.Strings.StringTable.eR())
+            Dim paragraphRightIndentPoints As Single? = ReadTwipAttribute(indentElement, WordMlNs + Global.App.Strings.StringTable.gV())
+            If Not paragraphRightIndentPoints.HasValue Then paragraphRightIndentPoints = ReadTwipAttribute(indentElement, WordMlNs + Global.App.Strings.StringTable.eS())
+            Dim paragraphFirstLineIndentPoints As Single? = ReadTwipAttribute(indentElement, WordMlNs + Global.App.Strings.StringTable.eU())
+            Dim paragraphHangingIndentPoints As Single? = ReadTwipAttribute(indentElement, WordMlNs + Global.App.Strings.StringTable.eV())
             If paragraphLeftIndentPoints.HasValue Then paragraph.LeftIndentPoints = paragraphLeftIndentPoints.Value
             If paragraphRightIndentPoints.HasValue Then paragraph.RightIndentPoints = paragraphRightIndentPoints.Value
             If paragraphFirstLineIndentPoints.HasValue Then paragraph.FirstLineIndentPoints = paragraphFirstLineIndentPoints.Value
@@ -1077,18 +1076,18 @@ Namespace EpubValidation
             If paragraphHangingIndentPoints.HasValue Then paragraph.FirstLineIndentPoints = -paragraphHangingIndentPoints.Value
 
             ' Run elements are taken from all descendants, so runs nested inside link or ruby
-            ' containers are reached too. Runs under a StringTable.bm() ancestor, and runs
+            ' containers are reached too. Runs under a StringTable.fK() ancestor, and runs
             ' containing bN() or bn() elements, are skipped completely.
-            For Each child As XElement In paragraphEl.Descendants(WordMlNs + Global.App.Strings.StringTable.bM())
-                If child.Ancestors(WordMlNs + Global.App.Strings.StringTable.bm()).Any() OrElse _
-                   child.Descendants(WordMlNs + Global.App.Strings.StringTable.bN()).Any() OrElse _
-                   child.Descendants(WordMlNs + Global.App.Strings.StringTable.bn()).Any() Then Continue For
+            For Each child As XElement In paragraphEl.Descendants(WordMlNs + Global.App.Strings.StringTable.fJ())
+                If child.Ancestors(WordMlNs + Global.App.Strings.StringTable.fK()).Any() OrElse _
+                   child.Descendants(WordMlNs + Global.App.Strings.StringTable.fM()).Any() OrElse _
+                   child.Descendants(WordMlNs + Global.App.Strings.StringTable.fN()).Any() Then Continue For
 
                 ' A note reference becomes a run with empty text that carries the note kind and
                 ' id. The label is filled in later by ResolveDocxNoteLabels. The footnote check
                 ' comes first, so a run holding both kinds of reference is treated as a footnote.
                 Dim footnoteReference As XElement = _
-                    child.Descendants(WordMlNs + Global.App.Strings.StringTable.aq()).FirstOrDefault()
+                    child.Descendants(WordMlNs + Global.App.Strings.StringTable.dP()).FirstOrDefault()
                 If footnoteReference IsNot Nothing Then
                     Dim noteRun As DocxRun = ReadRun(child, String.Empty, paragraph, styleMap)
                     noteRun.NoteKind = Global.App.Strings.StringTable.aL()
@@ -1118,23 +1117,23 @@ Namespace EpubValidation
                         ' the whole container's text and the ruby text, and it uses that first
                         ' run's formatting. The other base runs add nothing, so the base text is
                         ' not duplicated.
-                        Dim rubyEl As XElement = child.Ancestors(WordMlNs + Global.App.Strings.StringTable.ap()).FirstOrDefault()
+                        Dim rubyEl As XElement = child.Ancestors(WordMlNs + Global.App.Strings.StringTable.hG()).FirstOrDefault()
                         If rubyEl IsNot Nothing Then
-                            If Not child.Ancestors(WordMlNs + Global.App.Strings.StringTable.bO()).Any() Then
+                            If Not child.Ancestors(WordMlNs + Global.App.Strings.StringTable.fP()).Any() Then
                                 Dim rubyContainer As XElement = _
-                                    child.Ancestors(WordMlNs + Global.App.Strings.StringTable.bo()).FirstOrDefault()
+                                    child.Ancestors(WordMlNs + Global.App.Strings.StringTable.fQ()).FirstOrDefault()
                                 If rubyContainer IsNot Nothing Then
                                     Dim firstBaseRun As XElement = _
-                                        rubyContainer.Descendants(WordMlNs + Global.App.Strings.StringTable.bM()).FirstOrDefault()
+                                        rubyContainer.Descendants(WordMlNs + Global.App.Strings.StringTable.fJ()).FirstOrDefault()
                                     ' ReferenceEquals holds only for the first run found in
                                     ' document order within the container, so exactly one run per
                                     ' ruby group gets through.
                                     If firstBaseRun IsNot Nothing AndAlso ReferenceEquals(child, firstBaseRun) Then
                                         Dim groupText As String = ExtractTextNodeText(rubyContainer)
                                         If groupText.Length <> 0 Then
-                                            Dim rubyTextElement As XElement = rubyEl.Element(WordMlNs + Global.App.Strings.StringTable.bO())
+                                            Dim rubyTextElement As XElement = rubyEl.Element(WordMlNs + Global.App.Strings.StringTable.fP())
                                             If rubyTextElement Is Nothing Then
-                                                rubyTextElement = rubyEl.Descendants(WordMlNs + Global.App.Strings.StringTable.bO()).FirstOrDefault()
+                                                rubyTextElement = rubyEl.Descendants(WordMlNs + Global.App.Strings.StringTable.fP()).FirstOrDefault()
                                             End If
                                             Dim groupRubyText As String = _
                                                 ExtractTextNodeText(rubyTextElement)
@@ -1180,8 +1179,8 @@ Namespace EpubValidation
 
             ' A character style id not found in styleMap is ignored, and the run keeps the
             ' paragraph defaults.
-            Dim rPr As XElement = runEl.Element(WordMlNs + Global.App.Strings.StringTable.bc())
-            Dim styleId As String = GetWordAttributeValue(If(rPr Is Nothing, Nothing, rPr.Element(WordMlNs + Global.App.Strings.StringTable.bP())), WordMlNs + Global.App.Strings.StringTable.aB())
+            Dim rPr As XElement = runEl.Element(WordMlNs + Global.App.Strings.StringTable.eG())
+            Dim styleId As String = GetWordAttributeValue(If(rPr Is Nothing, Nothing, rPr.Element(WordMlNs + Global.App.Strings.StringTable.fS())), WordMlNs + Global.App.Strings.StringTable.aB())
             If Not String.IsNullOrWhiteSpace(styleId) Then
                 Dim styleInfo As StyleDefinition = Nothing
                 If styleMap.TryGetValue(styleId, styleInfo) AndAlso styleInfo IsNot Nothing Then
@@ -1201,7 +1200,7 @@ Namespace EpubValidation
             If textContainer Is Nothing Then Return String.Empty
 
             Dim builder As New StringBuilder()
-            For Each textEl As XElement In textContainer.Descendants(WordMlNs + Global.App.Strings.StringTable.bM())
+            For Each textEl As XElement In textContainer.Descendants(WordMlNs + Global.App.Strings.StringTable.fJ())
                 builder.Append(GetRunElementText(textEl))
             Next
             Return builder.ToString()
@@ -1224,13 +1223,13 @@ Namespace EpubValidation
             ' A run with no properties element keeps the values from the paragraph defaults and
             ' the character style unchanged.
             If rPr Is Nothing Then Return
-            Dim runFontSizePoints As Single? = ReadFontSize(rPr.Element(WordMlNs + Global.App.Strings.StringTable.bI()))
+            Dim runFontSizePoints As Single? = ReadFontSize(rPr.Element(WordMlNs + Global.App.Strings.StringTable.eX()))
             If runFontSizePoints.HasValue Then run.FontSizePoints = runFontSizePoints.Value
-            Dim runFontName As String = ReadFontName(rPr.Element(WordMlNs + Global.App.Strings.StringTable.bi()))
+            Dim runFontName As String = ReadFontName(rPr.Element(WordMlNs + Global.App.Strings.StringTable.eY()))
             If Not String.IsNullOrWhiteSpace(runFontName) Then run.FontName = runFontName
-            Dim runBold As Boolean? = ReadBooleanProperty(rPr.Element(WordMlNs + Global.App.Strings.StringTable.bJ()))
-            Dim runItalic As Boolean? = ReadBooleanProperty(rPr.Element(WordMlNs + Global.App.Strings.StringTable.bj()))
-            Dim runUnderline As Boolean? = ReadUnderlineProperty(rPr.Element(WordMlNs + Global.App.Strings.StringTable.bK()))
+            Dim runBold As Boolean? = ReadBooleanProperty(rPr.Element(WordMlNs + Global.App.Strings.StringTable.fA()))
+            Dim runItalic As Boolean? = ReadBooleanProperty(rPr.Element(WordMlNs + Global.App.Strings.StringTable.fB()))
+            Dim runUnderline As Boolean? = ReadUnderlineProperty(rPr.Element(WordMlNs + Global.App.Strings.StringTable.fD()))
             If runBold.HasValue Then run.Bold = runBold.Value
             If runItalic.HasValue Then run.Italic = runItalic.Value
             If runUnderline.HasValue Then run.Underline = runUnderline.Value
@@ -1242,16 +1241,16 @@ Namespace EpubValidation
         ''' separator of their own.
         ''' </summary>
         Private Shared Sub ReadTableParagraphs(tableEl As XElement, paragraphs As List(Of DocxParagraph), styleMap As Dictionary(Of String, StyleDefinition), images As Dictionary(Of String, DocxImage), hyperlinkTargetMap As Dictionary(Of String, String), ByRef fallbackParagraphCount As Integer)
-            For Each rowEl As XElement In tableEl.Elements(WordMlNs + Global.App.Strings.StringTable.bp())
+            For Each rowEl As XElement In tableEl.Elements(WordMlNs + Global.App.Strings.StringTable.fT())
                 Dim isFirstCellInRow As Boolean = True
-                For Each cellEl As XElement In rowEl.Elements(WordMlNs + Global.App.Strings.StringTable.bQ())
-                    ' Between cells of one row, a paragraph holding the StringTable.bq() text is
+                For Each cellEl As XElement In rowEl.Elements(WordMlNs + Global.App.Strings.StringTable.fV())
+                    ' Between cells of one row, a paragraph holding the StringTable.fW() text is
                     ' inserted. A row of two cells with one paragraph each adds three paragraphs:
                     ' cell, separator, cell.
                     If Not isFirstCellInRow Then
                         Dim separatorParagraph As New DocxParagraph()
                         separatorParagraph.Runs.Add(New DocxRun() With {
-                            .Text = Global.App.Strings.StringTable.bq()
+                            .Text = Global.App.Strings.StringTable.fW()
                         })
                         paragraphs.Add(separatorParagraph)
                     End If
@@ -1278,7 +1277,7 @@ Namespace EpubValidation
             Dim paragraph As New DocxParagraph()
             If paragraphEl Is Nothing Then Return paragraph
             Dim textBuilder As New StringBuilder()
-            For Each textEl As XElement In paragraphEl.Descendants(WordMlNs + Global.App.Strings.StringTable.z())
+            For Each textEl As XElement In paragraphEl.Descendants(WordMlNs + Global.App.Strings.StringTable.hF())
                 textBuilder.Append(textEl.Value)
             Next
             If textBuilder.Length > 0 Then paragraph.Runs.Add(New DocxRun() With {.Text = textBuilder.ToString()})
@@ -1290,28 +1289,28 @@ Namespace EpubValidation
 
         ''' <summary>
         ''' Converts only direct children of a run element, in order. Text is appended as is. Tabs
-        ''' become StringTable.bR(). Breaks become character 10, except those of the
-        ''' StringTable.bS() type, which ContainsPageBreak treats as a page break and which add
+        ''' become StringTable.fY(). Breaks become character 10, except those of the
+        ''' StringTable.gB() type, which ContainsPageBreak treats as a page break and which add
         ''' nothing here. Other unlisted children are ignored.
         ''' </summary>
         Private Shared Function GetRunElementText(el As XElement) As String
             Dim sb As New StringBuilder()
             For Each child As XElement In el.Elements()
-                If child.Name = WordMlNs + Global.App.Strings.StringTable.z() Then
+                If child.Name = WordMlNs + Global.App.Strings.StringTable.hF() Then
                     sb.Append(child.Value)
-                ElseIf child.Name = WordMlNs + Global.App.Strings.StringTable.Ba() Then
-                    sb.Append(Global.App.Strings.StringTable.bR())
-                ElseIf child.Name = WordMlNs + Global.App.Strings.StringTable.br() Then
-                    If Not GetWordAttributeValue(child, WordMlNs + Global.App.Strings.StringTable.Bh()).Equals( _
-                        Global.App.Strings.StringTable.bS(), StringComparison.OrdinalIgnoreCase) Then
+                ElseIf child.Name = WordMlNs + Global.App.Strings.StringTable.dY() Then
+                    sb.Append(Global.App.Strings.StringTable.fY())
+                ElseIf child.Name = WordMlNs + Global.App.Strings.StringTable.fZ() Then
+                    If Not GetWordAttributeValue(child, WordMlNs + Global.App.Strings.StringTable.eT()).Equals( _
+                        Global.App.Strings.StringTable.gB(), StringComparison.OrdinalIgnoreCase) Then
                         sb.Append(Convert.ToChar(10))
                     End If
-                ElseIf child.Name = WordMlNs + Global.App.Strings.StringTable.bs() Then
+                ElseIf child.Name = WordMlNs + Global.App.Strings.StringTable.gC() Then
                     sb.Append(Convert.ToChar(10))
-                ElseIf child.Name = WordMlNs + Global.App.Strings.StringTable.bT() Then
-                    sb.Append(Global.App.Strings.StringTable.bt())
-                ElseIf child.Name = WordMlNs + Global.App.Strings.StringTable.bU() Then
-                    ' A StringTable.bU() child becomes character code 173, and a bT() child
+                ElseIf child.Name = WordMlNs + Global.App.Strings.StringTable.gE() Then
+                    sb.Append(Global.App.Strings.StringTable.gF())
+                ElseIf child.Name = WordMlNs + Global.App.Strings.StringTable.gH() Then
+                    ' A StringTable.gH() child becomes character code 173, and a bT() child
                     ' becomes the bt() text.
                     sb.Append(Convert.ToChar(173))
                 End If
@@ -1320,16 +1319,16 @@ Namespace EpubValidation
         End Function
 
         ''' <summary>
-        ''' True when any descendant break has the StringTable.bS() type, or when any bu() element
+        ''' True when any descendant break has the StringTable.gB() type, or when any bu() element
         ''' is present. The result sets PageBreakAfter on both read and fallback paragraphs.
         ''' </summary>
         Private Shared Function ContainsPageBreak(el As XElement) As Boolean
-            For Each br As XElement In el.Descendants(WordMlNs + Global.App.Strings.StringTable.br())
-                If GetWordAttributeValue(br, WordMlNs + Global.App.Strings.StringTable.Bh()).Equals( _
-                    Global.App.Strings.StringTable.bS(), StringComparison.OrdinalIgnoreCase) Then Return True
+            For Each br As XElement In el.Descendants(WordMlNs + Global.App.Strings.StringTable.fZ())
+                If GetWordAttributeValue(br, WordMlNs + Global.App.Strings.StringTable.eT()).Equals( _
+                    Global.App.Strings.StringTable.gB(), StringComparison.OrdinalIgnoreCase) Then Return True
             Next
             ' Word の自動分割ページは型付き w:br として保存されないため別経路で検出する。
-            Return el.Descendants(WordMlNs + Global.App.Strings.StringTable.bu()).Any()
+            Return el.Descendants(WordMlNs + Global.App.Strings.StringTable.gI()).Any()
         End Function
 
         ''' <summary>
@@ -1376,10 +1375,10 @@ Namespace EpubValidation
         Private Shared Function IsVisibleContentParagraph(paragraph As DocxParagraph) As Boolean
             Dim styleId As String = NormalizeWordStyleKey(paragraph.StyleId)
             Dim styleName As String = NormalizeWordStyleKey(paragraph.StyleName)
-            Return styleId = Global.App.Strings.StringTable.aG() OrElse styleId = Global.App.Strings.StringTable.bV() OrElse _
-                   styleId = Global.App.Strings.StringTable.bv() OrElse styleId = Global.App.Strings.StringTable.bW() OrElse _
-                   styleName = Global.App.Strings.StringTable.aG() OrElse styleName = Global.App.Strings.StringTable.bV() OrElse _
-                   styleName = Global.App.Strings.StringTable.bv() OrElse styleName = Global.App.Strings.StringTable.bW()
+            Return styleId = Global.App.Strings.StringTable.aG() OrElse styleId = Global.App.Strings.StringTable.gK() OrElse _
+                   styleId = Global.App.Strings.StringTable.gL() OrElse styleId = Global.App.Strings.StringTable.gN() OrElse _
+                   styleName = Global.App.Strings.StringTable.aG() OrElse styleName = Global.App.Strings.StringTable.gK() OrElse _
+                   styleName = Global.App.Strings.StringTable.gL() OrElse styleName = Global.App.Strings.StringTable.gN()
         End Function
 
         ''' <summary>
@@ -1392,7 +1391,7 @@ Namespace EpubValidation
             Dim outlineLevel As Integer
             ' A direct outline level outranks everything else, including a style id that maps to a
             ' different level.
-            If Integer.TryParse(GetWordAttributeValue(If(pPr Is Nothing, Nothing, pPr.Element(WordMlNs + Global.App.Strings.StringTable.bD())), WordMlNs + Global.App.Strings.StringTable.aB()), outlineLevel) AndAlso outlineLevel >= 0 AndAlso outlineLevel <= 2 Then
+            If Integer.TryParse(GetWordAttributeValue(If(pPr Is Nothing, Nothing, pPr.Element(WordMlNs + Global.App.Strings.StringTable.eI())), WordMlNs + Global.App.Strings.StringTable.aB()), outlineLevel) AndAlso outlineLevel >= 0 AndAlso outlineLevel <= 2 Then
                 Return outlineLevel + 1
             End If
 
@@ -1417,11 +1416,11 @@ Namespace EpubValidation
         ''' </summary>
         Private Shared Function GetHeadingLevelByName(styleName As String) As Integer
             Select Case styleName
-                Case Global.App.Strings.StringTable.bw(), Global.App.Strings.StringTable.bX()
+                Case Global.App.Strings.StringTable.gO(), Global.App.Strings.StringTable.gQ()
                     Return 1
-                Case Global.App.Strings.StringTable.bx(), Global.App.Strings.StringTable.bY()
+                Case Global.App.Strings.StringTable.gR(), Global.App.Strings.StringTable.gT()
                     Return 2
-                Case Global.App.Strings.StringTable.by(), Global.App.Strings.StringTable.bZ()
+                Case Global.App.Strings.StringTable.gU(), Global.App.Strings.StringTable.gW()
                     Return 3
                 Case Else
                     Return 0
@@ -1435,7 +1434,7 @@ Namespace EpubValidation
         ''' </summary>
         Private Shared Function NormalizeWordStyleKey(value As String) As String
             If String.IsNullOrWhiteSpace(value) Then Return String.Empty
-            Return value.Replace(Global.App.Strings.StringTable.BC(), String.Empty, StringComparison.Ordinal).Replace(Global.App.Strings.StringTable.bq(), String.Empty, StringComparison.Ordinal).Replace(Global.App.Strings.StringTable.bz(), String.Empty, StringComparison.Ordinal).Replace(Global.App.Strings.StringTable.bt(), String.Empty, StringComparison.Ordinal).ToLowerInvariant()
+            Return value.Replace(Global.App.Strings.StringTable.BC(), String.Empty).Replace(Global.App.Strings.StringTable.fW(), String.Empty).Replace(Global.App.Strings.StringTable.gX(), String.Empty).Replace(Global.App.Strings.StringTable.gF(), String.Empty).ToLowerInvariant()
         End Function
 
         ''' <summary>
@@ -1449,10 +1448,10 @@ Namespace EpubValidation
             Select Case value.ToLowerInvariant()
                 Case Global.App.Strings.StringTable.CA()
                     Return Global.App.Strings.StringTable.CA()
-                Case Global.App.Strings.StringTable.Bz(), Global.App.Strings.StringTable.bg()
-                    Return Global.App.Strings.StringTable.bg()
-                Case Global.App.Strings.StringTable.BZ(), Global.App.Strings.StringTable.bG(), Global.App.Strings.StringTable.Ca(), Global.App.Strings.StringTable.CB()
-                    Return Global.App.Strings.StringTable.bG()
+                Case Global.App.Strings.StringTable.gV(), Global.App.Strings.StringTable.eS()
+                    Return Global.App.Strings.StringTable.eS()
+                Case Global.App.Strings.StringTable.BZ(), Global.App.Strings.StringTable.eR(), Global.App.Strings.StringTable.gY(), Global.App.Strings.StringTable.CB()
+                    Return Global.App.Strings.StringTable.eR()
                 Case Else
                     Return String.Empty
             End Select
@@ -1466,9 +1465,9 @@ Namespace EpubValidation
         Private Shared Function ReadFontName(rFontsElement As XElement) As String
             If rFontsElement Is Nothing Then Return String.Empty
 
-            Dim fontName As String = GetWordAttributeValue(rFontsElement, WordMlNs + Global.App.Strings.StringTable.Cb())
+            Dim fontName As String = GetWordAttributeValue(rFontsElement, WordMlNs + Global.App.Strings.StringTable.gZ())
             If String.IsNullOrWhiteSpace(fontName) Then fontName = GetWordAttributeValue(rFontsElement, WordMlNs + Global.App.Strings.StringTable.CC())
-            If String.IsNullOrWhiteSpace(fontName) Then fontName = GetWordAttributeValue(rFontsElement, WordMlNs + Global.App.Strings.StringTable.Cc())
+            If String.IsNullOrWhiteSpace(fontName) Then fontName = GetWordAttributeValue(rFontsElement, WordMlNs + Global.App.Strings.StringTable.hA())
             Return fontName
         End Function
 
@@ -1514,7 +1513,7 @@ Namespace EpubValidation
 
             Dim value As String = GetWordAttributeValue(element, WordMlNs + Global.App.Strings.StringTable.aB())
             If String.IsNullOrEmpty(value) Then Return True
-            If value.Equals(Global.App.Strings.StringTable.CD(), StringComparison.OrdinalIgnoreCase) OrElse value.Equals(Global.App.Strings.StringTable.Cd(), StringComparison.OrdinalIgnoreCase) OrElse value.Equals(Global.App.Strings.StringTable.CE(), StringComparison.OrdinalIgnoreCase) Then Return False
+            If value.Equals(Global.App.Strings.StringTable.CD(), StringComparison.OrdinalIgnoreCase) OrElse value.Equals(Global.App.Strings.StringTable.hB(), StringComparison.OrdinalIgnoreCase) OrElse value.Equals(Global.App.Strings.StringTable.CE(), StringComparison.OrdinalIgnoreCase) Then Return False
             Return True
         End Function
 
@@ -1527,7 +1526,7 @@ Namespace EpubValidation
             If element Is Nothing Then Return Nothing
 
             Dim value As String = GetWordAttributeValue(element, WordMlNs + Global.App.Strings.StringTable.aB())
-            If value.Equals(Global.App.Strings.StringTable.Ce(), StringComparison.OrdinalIgnoreCase) OrElse value.Equals(Global.App.Strings.StringTable.CD(), StringComparison.OrdinalIgnoreCase) OrElse value.Equals(Global.App.Strings.StringTable.Cd(), StringComparison.OrdinalIgnoreCase) Then
+            If value.Equals(Global.App.Strings.StringTable.hC(), StringComparison.OrdinalIgnoreCase) OrElse value.Equals(Global.App.Strings.StringTable.CD(), StringComparison.OrdinalIgnoreCase) OrElse value.Equals(Global.App.Strings.StringTable.hB(), StringComparison.OrdinalIgnoreCase) Then
                 Return False
             End If
 

@@ -50,7 +50,7 @@ Friend NotInheritable Class DocxRunFormatter
             text = ToKanjiNumerals(text)
         End If
 
-        Dim lines As String() = text.Replace(ToChar(13).ToString(), String.Empty, StringComparison.Ordinal).
+        Dim lines As String() = text.Replace(ToChar(13).ToString(), String.Empty).
                           Split(New Char() {ToChar(10)})
 
         Dim builder As StringBuilder = New StringBuilder()

@@ -142,8 +142,7 @@ Friend NotInheritable Class EpubCheckRunner
             File.Copy(epubPath, epubCopy, True)
             Dim startInfo As New ProcessStartInfo()
             startInfo.FileName = javaPath
-            ' UseShellExecute must be False for stream redirection and for ArgumentList to be
-            ' used.
+            ' UseShellExecute must be False for stream redirection.
             startInfo.UseShellExecute = False
             startInfo.CreateNoWindow = True
             startInfo.RedirectStandardOutput = True
@@ -151,13 +150,9 @@ Friend NotInheritable Class EpubCheckRunner
             startInfo.StandardOutputEncoding = Encoding.UTF8
             startInfo.StandardErrorEncoding = Encoding.UTF8
             startInfo.WorkingDirectory = workDir
-            ' ArgumentList quotes each entry itself, so paths with spaces need no manual quoting;
-            ' three fixed arguments come first, then the jar path, with the EPUB copy last.
-            startInfo.ArgumentList.Add(StringTable.GetString905())
-            startInfo.ArgumentList.Add(StringTable.GetString906())
-            startInfo.ArgumentList.Add(StringTable.GetString907())
-            startInfo.ArgumentList.Add(jarPath)
-            startInfo.ArgumentList.Add(epubCopy)
+            ' Each argument is quoted, so paths with spaces stay one argument; three fixed
+            ' arguments come first, then the jar path, with the EPUB copy last.
+            startInfo.Arguments = """" & String.Join(""" """, StringTable.GetString905(), StringTable.GetString906(), StringTable.GetString907(), jarPath, epubCopy) & """"
 
             Using validatorProcess As New Process()
                 validatorProcess.StartInfo = startInfo
@@ -171,7 +166,7 @@ Friend NotInheritable Class EpubCheckRunner
                 Dim stdoutTask As Task(Of String) = validatorProcess.StandardOutput.ReadToEndAsync()
                 Dim stderrTask As Task(Of String) = validatorProcess.StandardError.ReadToEndAsync()
 
-                Await validatorProcess.WaitForExitAsync()
+                Await Task.Run(Sub() validatorProcess.WaitForExit())
 
                 Dim stdoutText As String = Await stdoutTask
                 Dim stderrText As String = Await stderrTask
@@ -276,7 +271,7 @@ Friend NotInheritable Class EpubCheckRunner
         If Not String.IsNullOrWhiteSpace(pathVariable) Then
             ' Blank entries are skipped, and each entry has spaces and surrounding double quotes
             ' removed before the executable name is appended; the first entry holding it wins.
-            Dim pathEntries As String() = pathVariable.Split(Path.PathSeparator, StringSplitOptions.None)
+            Dim pathEntries As String() = pathVariable.Split({Path.PathSeparator}, StringSplitOptions.None)
             For Each pathEntry As String In pathEntries
                 If String.IsNullOrWhiteSpace(pathEntry) Then Continue For
                 Dim entryJava As String = NormalizeJavaPath(Path.Combine(pathEntry.Trim().Trim(""""c), StringTable.GetString453()))

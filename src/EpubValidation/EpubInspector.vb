@@ -156,7 +156,7 @@ Friend NotInheritable Class EpubInspector
                 ' Appending String.Empty turns a missing element's Nothing into an empty string,
                 ' so Trim and the comparisons below never see Nothing.
                 Dim titleValue As String = (metadataElement.Element(dcNs + StringTable.aG())?.Value & String.Empty).Trim()
-                Dim authorValue As String = (metadataElement.Element(dcNs + StringTable.ag())?.Value & String.Empty).Trim()
+                Dim authorValue As String = (metadataElement.Element(dcNs + StringTable.dF())?.Value & String.Empty).Trim()
                 Dim languageValue As String = (metadataElement.Element(dcNs + StringTable.GetString488())?.Value & String.Empty).Trim()
 
                 If titleValue = StringTable.GetString444() Then
@@ -320,7 +320,7 @@ Friend NotInheritable Class EpubInspector
 
             Dim isVerticalNav As Boolean = False
             For Each navAttribute As XAttribute In navElement.Attributes()
-                If String.Equals(navAttribute.Name.LocalName, StringTable.Bh(), StringComparison.OrdinalIgnoreCase) AndAlso
+                If String.Equals(navAttribute.Name.LocalName, StringTable.eT(), StringComparison.OrdinalIgnoreCase) AndAlso
                    navAttribute.Value.IndexOf(StringTable.GetString818(), StringComparison.OrdinalIgnoreCase) >= 0 Then
                     isVerticalNav = True
                     Exit For
@@ -391,7 +391,7 @@ Friend NotInheritable Class EpubInspector
                     result.AddInfo(StringTable.GetString771() & fullName & StringTable.GetString772() & idAttribute.Value)
                 End If
 
-                If String.Equals(element.Name.LocalName, StringTable.ap(), StringComparison.OrdinalIgnoreCase) Then
+                If String.Equals(element.Name.LocalName, StringTable.hG(), StringComparison.OrdinalIgnoreCase) Then
                     result.RubyCount += 1
 
                     Dim hasRt As Boolean = False
@@ -400,7 +400,7 @@ Friend NotInheritable Class EpubInspector
                     ' inside the ruby element leaves hasRt False and triggers the missing-child
                     ' warning.
                     For Each childElement As XElement In element.Elements()
-                        If String.Equals(childElement.Name.LocalName, StringTable.bO(), StringComparison.OrdinalIgnoreCase) Then
+                        If String.Equals(childElement.Name.LocalName, StringTable.fP(), StringComparison.OrdinalIgnoreCase) Then
                             hasRt = True
                             If String.IsNullOrWhiteSpace(childElement.Value) Then
                                 result.AddWarning(StringTable.GetString773() & fullName)
@@ -452,7 +452,7 @@ Friend NotInheritable Class EpubInspector
                     ' GetString782. An attribute with the same local name in another namespace is
                     ' ignored.
                     For Each attribute As XAttribute In element.Attributes()
-                        If attribute.Name.LocalName.Equals(StringTable.Bh(), StringComparison.OrdinalIgnoreCase) AndAlso
+                        If attribute.Name.LocalName.Equals(StringTable.eT(), StringComparison.OrdinalIgnoreCase) AndAlso
                            attribute.Name.NamespaceName = StringTable.GetString782() Then
                             typeValue = attribute.Value
                             Exit For
@@ -541,7 +541,7 @@ Friend NotInheritable Class EpubInspector
         xmlDoc As XDocument,
         result As EpubReport)
 
-        If Not xhtmlPath.StartsWith(StringTable.cm(), StringComparison.OrdinalIgnoreCase) Then
+        If Not xhtmlPath.StartsWith(StringTable.hD(), StringComparison.OrdinalIgnoreCase) Then
             Return
         End If
 
@@ -600,13 +600,13 @@ Friend NotInheritable Class EpubInspector
             Return StringTable.GetString444()
         End If
 
-        Dim normalized As String = rawText.Replace(Convert.ToChar(13).ToString(), StringTable.BC(), StringComparison.Ordinal)
-        normalized = normalized.Replace(Convert.ToChar(10).ToString(), StringTable.BC(), StringComparison.Ordinal)
+        Dim normalized As String = rawText.Replace(Convert.ToChar(13).ToString(), StringTable.BC())
+        normalized = normalized.Replace(Convert.ToChar(10).ToString(), StringTable.BC())
 
         ' Replace runs repeatedly because one pass can leave new occurrences formed from the
         ' replacements. The loop only ends if BC() does not itself rebuild GetString799.
-        While normalized.Contains(StringTable.GetString799(), StringComparison.Ordinal)
-            normalized = normalized.Replace(StringTable.GetString799(), StringTable.BC(), StringComparison.Ordinal)
+        While normalized.Contains(StringTable.GetString799())
+            normalized = normalized.Replace(StringTable.GetString799(), StringTable.BC())
         End While
 
         Return normalized.Trim()
@@ -646,8 +646,8 @@ Friend NotInheritable Class EpubInspector
         For Each entry As ZipArchiveEntry In archive.Entries
             Dim lowerFullName As String = entry.FullName.ToLowerInvariant()
 
-            If Not (lowerFullName.EndsWith(StringTable.Bm(), StringComparison.Ordinal) OrElse
-                    lowerFullName.EndsWith(StringTable.Bn(), StringComparison.Ordinal) OrElse
+            If Not (lowerFullName.EndsWith(StringTable.fI(), StringComparison.Ordinal) OrElse
+                    lowerFullName.EndsWith(StringTable.fL(), StringComparison.Ordinal) OrElse
                     lowerFullName.EndsWith(StringTable.BO(), StringComparison.Ordinal)) Then
                 Continue For
             End If
@@ -869,13 +869,13 @@ Friend NotInheritable Class EpubInspector
         Dim baseDirectory As String = If(slashIndex >= 0, basePath.Substring(0, slashIndex), String.Empty)
         Dim segments As New List(Of String)
 
-        For Each segment As String In baseDirectory.Split("/"c, StringSplitOptions.RemoveEmptyEntries)
+        For Each segment As String In baseDirectory.Split({"/"c}, StringSplitOptions.RemoveEmptyEntries)
             segments.Add(segment)
         Next
 
         ' The BU() to Bu() replacement runs before splitting on '/'. Empty segments from repeated
         ' or leading separators are dropped.
-        Dim relativeSegments As String() = relativePath.Replace(StringTable.BU(), StringTable.Bu(), StringComparison.Ordinal).Split("/"c, StringSplitOptions.RemoveEmptyEntries)
+        Dim relativeSegments As String() = relativePath.Replace(StringTable.BU(), StringTable.gG()).Split({"/"c}, StringSplitOptions.RemoveEmptyEntries)
 
         For Each relativeSegment As String In relativeSegments
             If relativeSegment = StringTable.F() Then
@@ -891,7 +891,7 @@ Friend NotInheritable Class EpubInspector
             End If
         Next
 
-        Return String.Join(StringTable.Bu(), segments)
+        Return String.Join(StringTable.gG(), segments)
     End Function
 
     ''' <summary>
@@ -928,7 +928,7 @@ Friend NotInheritable Class EpubInspector
         tokenValue As String,
         expectedToken As String) As Boolean
 
-        Dim tokens As String() = tokenValue.Split(" "c, StringSplitOptions.RemoveEmptyEntries)
+        Dim tokens As String() = tokenValue.Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
 
         For Each token In tokens
             If String.Equals(token, expectedToken, StringComparison.OrdinalIgnoreCase) Then
@@ -946,7 +946,7 @@ Friend NotInheritable Class EpubInspector
         tokenValue As String,
         expectedToken As String) As Boolean
 
-        Dim tokens As String() = tokenValue.Split(" "c, StringSplitOptions.RemoveEmptyEntries)
+        Dim tokens As String() = tokenValue.Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
 
         For Each token In tokens
             If String.Equals(token, expectedToken, StringComparison.OrdinalIgnoreCase) Then

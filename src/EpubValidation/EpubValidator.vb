@@ -104,7 +104,7 @@ Friend NotInheritable Class EpubValidator
                 End If
 
                 ' Ordinal, case-sensitive substring test over the whole entry text.
-                If Not ReadEntryText(archive, StringTable.GetString280()).Contains(StringTable.GetString501(), StringComparison.Ordinal) Then
+                If Not ReadEntryText(archive, StringTable.GetString280()).Contains(StringTable.GetString501()) Then
                     AddError(result, StringTable.GetString502())
                 End If
 
@@ -201,8 +201,8 @@ Friend NotInheritable Class EpubValidator
     ''' segments x, GetString146, y gives a,b,x, then a,b, then a,b,y, joined with GetString145.
     ''' </summary>
     Private Shared Function ResolvePath(ByVal baseDirectory As String, ByVal targetPath As String) As String
-        Dim parts As List(Of String) = New List(Of String)(baseDirectory.Split("/"c, StringSplitOptions.RemoveEmptyEntries))
-        Dim segments As String() = targetPath.Replace(StringTable.GetString144(), StringTable.GetString145(), StringComparison.Ordinal).Split("/"c, StringSplitOptions.RemoveEmptyEntries)
+        Dim parts As List(Of String) = New List(Of String)(baseDirectory.Split({"/"c}, StringSplitOptions.RemoveEmptyEntries))
+        Dim segments As String() = targetPath.Replace(StringTable.GetString144(), StringTable.GetString145()).Split({"/"c}, StringSplitOptions.RemoveEmptyEntries)
 
         For Each segment As String In segments
             If segment = StringTable.CurrentDirectorySegment() Then

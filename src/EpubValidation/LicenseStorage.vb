@@ -84,12 +84,12 @@ Partial Friend NotInheritable Class LicenseStorage
             Return False
         End If
 
-        Dim actualHash As Byte() = SHA256.HashData(Encoding.UTF8.GetBytes(normalizedCode))
+        Dim actualHash As Byte() = SHA256.Create().ComputeHash(Encoding.UTF8.GetBytes(normalizedCode))
         Dim expectedHash As Byte() = FromHex(String.Concat(ExpectedHashParts))
 
-        ' The length check covers the case where FromHex returned an empty array. FixedTimeEquals
-        ' then compares the digests without exiting at the first differing byte.
-        If actualHash.Length <> expectedHash.Length OrElse Not CryptographicOperations.FixedTimeEquals(actualHash, expectedHash) Then
+        ' The length check covers the case where FromHex returned an empty array. The byte-wise
+        ' Xor then compares the digests without exiting at the first differing byte.
+        If actualHash.Length <> expectedHash.Length OrElse actualHash.Zip(expectedHash, Function(a, b) a Xor b).Aggregate(0, Function(acc, x) acc Or x) <> 0 Then
             message = StringTable.GetString610()
 
             Return False

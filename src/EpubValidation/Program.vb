@@ -10,12 +10,11 @@ Namespace EpubValidation
         Public Sub Main()
             ' Exception routing is set before any form exists. CatchException sends UI-thread
             ' exceptions to OnThreadException, and the message loop keeps running afterwards;
-            ' exceptions from other threads reach OnUnhandledException. The DPI and rendering
-            ' settings must also come before MainForm is created.
+            ' exceptions from other threads reach OnUnhandledException. The rendering settings
+            ' must also come before MainForm is created.
             Application.SetUnhandledExceptionMode(UnhandledExceptionMode.CatchException)
             AddHandler Application.ThreadException, AddressOf OnThreadException
             AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf OnUnhandledException
-            Application.SetHighDpiMode(HighDpiMode.PerMonitorV2)
             Application.EnableVisualStyles()
             Application.SetCompatibleTextRenderingDefault(False)
             Application.Run(New WordToVerticalEpub.MainForm())

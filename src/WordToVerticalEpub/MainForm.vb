@@ -147,7 +147,7 @@ Public NotInheritable Class MainForm
         optionsPanel.Controls.Add(topRow)
 
         Dim textModeGroup As GroupBox = New GroupBox() With {.Text = StringTable.GetString627(), .AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink, .Margin = New Padding(0, 2, 0, 8), .Padding = New Padding(10, 6, 10, 8)}
-        Dim modeRow = New FlowLayoutPanel() With {.AutoSize = True, .FlowDirection = FlowDirection.LeftToRight, .WrapContents = False, .Dock = DockStyle.Fill}
+        Dim modeRow = New FlowLayoutPanel() With {.AutoSize = True, .FlowDirection = FlowDirection.LeftToRight, .WrapContents = False, .AutoSizeMode = AutoSizeMode.GrowAndShrink, .Location = textModeGroup.DisplayRectangle.Location}
         autoTcyRadioButton.Text = StringTable.GetString628()
         autoTcyRadioButton.AutoSize = True
         kanjiNumbersRadioButton.Text = StringTable.GetString629()
@@ -162,7 +162,7 @@ Public NotInheritable Class MainForm
 
         Dim tocGroup As GroupBox = New GroupBox() With {.Text = StringTable.GetString631(), .AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink, .Margin = New Padding(0, 2, 0, 8), .Padding = New Padding(10, 6, 10, 8)}
         Dim tocRow = New FlowLayoutPanel() With {.AutoSize = True, .FlowDirection = FlowDirection.LeftToRight, .WrapContents = True}
-        tocRow.Dock = DockStyle.Fill
+        tocRow.AutoSizeMode = AutoSizeMode.GrowAndShrink : tocRow.Location = tocGroup.DisplayRectangle.Location
         ' A width cap of 900 with WrapContents on lets the three contents check boxes wrap onto a
         ' second line, rather than widen the group, when their captions are long.
         tocRow.MaximumSize = New Size(900, 0)
@@ -188,7 +188,7 @@ Public NotInheritable Class MainForm
         optionsPanel.Controls.Add(tocGroup)
 
         Dim titlePageGroup As GroupBox = New GroupBox() With {.Text = StringTable.GetString635(), .AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink, .Margin = New Padding(0, 8, 0, 0), .Padding = New Padding(10, 6, 10, 8)}
-        Dim titlePageRow = New FlowLayoutPanel() With {.AutoSize = True, .FlowDirection = FlowDirection.LeftToRight, .WrapContents = False, .Dock = DockStyle.Fill}
+        Dim titlePageRow = New FlowLayoutPanel() With {.AutoSize = True, .FlowDirection = FlowDirection.LeftToRight, .WrapContents = False, .AutoSizeMode = AutoSizeMode.GrowAndShrink, .Location = titlePageGroup.DisplayRectangle.Location}
         createTitlePageRadioButton.Text = StringTable.GetString636()
         createTitlePageRadioButton.AutoSize = True
         wordFirstPageTitleRadioButton.Text = StringTable.GetString637()
