@@ -534,7 +534,7 @@ Namespace App.Strings
         End Function
 
         Public Shared Function GetString956() As String
-            Return "変換時の検証エラー: "
+            Return "変換時の検証: "
         End Function
 
         Public Shared Function GetString957() As String
