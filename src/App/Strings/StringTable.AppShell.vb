@@ -81,11 +81,11 @@ Namespace App.Strings
         End Function
 
         Public Shared Function GetString522() As String
-            Return "縦中横を自動設定: 本文中の短い半角の数字や英字（「12」「OK」など）を自動で縦中横にし、縦書きでも横向きに倒れずに読めるようにします。"
+            Return "半角英数字を自動で縦中横にする: 本文中の短い半角の数字や英字（「12」「OK」など）を自動で縦中横にし、縦書きでも横向きに倒れずに読めるようにします。"
         End Function
 
         Public Shared Function GetString523() As String
-            Return "漢数字に変換: 算用数字を「百二十三」のような漢数字に置き換えます。変換しない: 原稿の文字をそのまま使います。"
+            Return "数字を漢数字に変換する: 算用数字を「百二十三」のような漢数字に置き換えます。変換しない: 原稿の文字をそのまま使います。"
         End Function
 
         Public Shared Function GetString524() As String
@@ -93,7 +93,7 @@ Namespace App.Strings
         End Function
 
         Public Shared Function GetString525() As String
-            Return "目次を作成する設定をオンにすると、見出し 1 の段落から目次を作ります。原稿に Word の目次がある場合は、そちらを優先して使うこともできます。見出し 1 で分割する設定をオンにすると、見出し 1 ごとにファイルを分け、章の始まりが必ず新しいページになります。"
+            Return "目次を作成する設定をオンにすると、見出し 1～3 の段落から目次を作ります。原稿に Word の目次がある場合は、そちらを優先して使うこともできます。見出し 1 で分割する設定をオンにすると、見出し 1 ごとにファイルを分け、章の始まりが必ず新しいページになります。"
         End Function
 
         Public Shared Function GetString526() As String
@@ -101,11 +101,11 @@ Namespace App.Strings
         End Function
 
         Public Shared Function GetString527() As String
-            Return "扉を作成: 入力したタイトル・サブタイトル・著者から扉のページを作ります。Word の 1 ページ目を扉にする: 原稿の 1 ページ目を画像にして扉として使い、本文は 2 ページ目から始まります。扉なし: 扉を付けません。"
+            Return "タイトルページを自動作成する: 入力したタイトル・サブタイトル・著者から扉のページを作ります。Word の 1 ページ目をタイトルページにする: 原稿の 1 ページ目を画像にして扉として使い、本文は 2 ページ目から始まります。タイトルページなし: 扉を付けません。"
         End Function
 
         Public Shared Function GetString528() As String
-            Return "扉の設定の横にある初期化用のボタンを押すと、本文の変換・目次・扉の設定とウィンドウの大きさが最初の状態に戻ります（原稿、出力先、著者名はそのままです）。"
+            Return "タイトルページの設定の横にある「既定値に戻す」ボタンを押すと、本文の変換・目次・扉の設定とウィンドウの大きさが最初の状態に戻ります（原稿、出力先、著者名はそのままです）。"
         End Function
 
         Public Shared Function GetString529() As String
@@ -121,7 +121,7 @@ Namespace App.Strings
         End Function
 
         Public Shared Function GetString532() As String
-            Return "検査: 作成した EPUB の構成やルビ、縦中横などをこのプログラム自身で調べ、エラーと警告を一覧にします。結果はコピーしたり、ファイルに保存したりできます。EPUB チェック: Java と EPUBCheck を使って、EPUB が規格に合っているかを検証します。"
+            Return "EPUB 検査: 作成した EPUB の構成やルビ、縦中横などをこのプログラム自身で調べ、エラーと警告を一覧にします。結果はコピーしたり、ファイルに保存したりできます。EPUBCheck で検証: Java と EPUBCheck を使って、EPUB が規格に合っているかを検証します。"
         End Function
 
         Public Shared Function GetString533() As String
