@@ -374,7 +374,7 @@ Namespace App.Strings
         End Function
 
         Public Shared Function GetString834() As String
-            Return "電子書籍ビューアー、EPUBCheck（epubcheck.jar）、Java（java.exe）の場所を指定します。「自動検出」を押すと既定の場所を探します。空欄のまま適用すると保存済みの設定を解除します。"
+            Return "電子書籍ビューアー、EPUBCheck、Java の場所を指定します（空欄で適用すると解除）。"
         End Function
 
         Public Shared Function GetString835() As String
