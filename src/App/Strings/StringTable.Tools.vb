@@ -86,7 +86,7 @@ Namespace App.Strings
         End Function
 
         Public Shared Function GetString35() As String
-            Return "ビューアーで開く"
+            Return "ビューアで開く"
         End Function
 
         Public Shared Function GetString36() As String
@@ -98,15 +98,15 @@ Namespace App.Strings
         End Function
 
         Public Shared Function GetString38() As String
-            Return "電子書籍ビューアーが見つかりませんでした。設定画面でビューアーの実行ファイルを指定してください。"
+            Return "電子書籍ビューアが見つかりませんでした。設定画面でビューアの実行ファイルを指定してください。"
         End Function
 
         Public Shared Function GetString39() As String
-            Return "電子書籍ビューアー"
+            Return "電子書籍ビューア"
         End Function
 
         Public Shared Function GetString40() As String
-            Return "ビューアーを起動できませんでした"
+            Return "ビューアを起動できませんでした"
         End Function
 
         Public Shared Function GetString41() As String
@@ -282,7 +282,7 @@ Namespace App.Strings
         End Function
 
         Public Shared Function GetString587() As String
-            Return "電子書籍ビューアーの実行ファイルが見つかりません。設定画面で場所を指定してください。"
+            Return "電子書籍ビューアの実行ファイルが見つかりません。設定画面で場所を指定してください。"
         End Function
 
         Public Shared Function GetString588() As String
@@ -374,7 +374,7 @@ Namespace App.Strings
         End Function
 
         Public Shared Function GetString834() As String
-            Return "電子書籍ビューアー、EPUBCheck、Java の場所を指定します（空欄で適用すると解除）。"
+            Return "電子書籍ビューア、EPUBCheck、Java の場所を指定します（空欄で適用すると解除）。"
         End Function
 
         Public Shared Function GetString835() As String
@@ -406,7 +406,7 @@ Namespace App.Strings
         End Function
 
         Public Shared Function GetString842() As String
-            Return "電子書籍ビューアーの実行ファイルを選択"
+            Return "電子書籍ビューアの実行ファイルを選択"
         End Function
 
         Public Shared Function GetString843() As String
