@@ -223,7 +223,6 @@ Friend NotInheritable Class SettingsForm
         Dim descriptionLabel As New Label() With {
             .Text = StringTable.GetString834(),
             .AutoSize = True,
-            .MaximumSize = New Size(700, 0),
             .Margin = New Padding(0, 0, 0, 14)
         }
         root.Controls.Add(descriptionLabel, 0, 1)
