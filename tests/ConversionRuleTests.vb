@@ -94,8 +94,18 @@ Public Class ConversionRuleTests
     <Fact>
     Public Sub CountsCharactersWithoutContentsStyles()
         Dim docx = Path.Combine(folder, "count.docx")
-        DocxFactory.Write(docx, {DocxFactory.Paragraph("目次の行", "TOC1"), DocxFactory.Paragraph("本文 です")})
-        Assert.Equal(4, DocxCharCounter.CountCharacters(docx))
+        Dim textBox = "<w:p><w:r><w:t>外</w:t></w:r><w:r><w:pict><v:shape xmlns:v=""urn:schemas-microsoft-com:vml""><v:textbox><w:txbxContent>" &
+            DocxFactory.Paragraph("内") & DocxFactory.Paragraph("目次", "TOC1") & "</w:txbxContent></v:textbox></v:shape></w:pict></w:r></w:p>"
+        DocxFactory.Write(docx, {DocxFactory.Paragraph("目次の行", "TOC1"), DocxFactory.Paragraph("本文 です"), textBox})
+        Assert.Equal(6, DocxCharCounter.CountCharacters(docx))
+    End Sub
+
+    <Fact>
+    Public Sub DrawsTheAuthorLineUnderATitleAtItsSmallestSize()
+        Using page As New Drawing.Bitmap(New MemoryStream(TitlePageRenderer.RenderTitlePng(New String("長"c, 40), Nothing, New String("著"c, 30))))
+            Dim inked = Enumerable.Range(1200, 1100).Count(Function(y) page.GetPixel(220, y).GetBrightness() < 0.5F)
+            Assert.True(inked > 0)
+        End Using
     End Sub
 
     <Fact>

@@ -48,7 +48,9 @@ Friend NotInheritable Class DocxCharCounter
                         Continue For
                     End If
 
-                    For Each textNode In paragraphNode.Descendants(WordNamespace + StringTable.GetString51())
+                    ' Text of a paragraph nested inside this one, such as a text box, is left to
+                    ' that paragraph, so it is counted once and an excluded one is not counted.
+                    For Each textNode In paragraphNode.Descendants(WordNamespace + StringTable.GetString51()).Where(Function(t) t.Ancestors(WordNamespace + StringTable.GetString50()).First() Is paragraphNode)
                         Dim text = textNode.Value
                         For Each currentChar In text
                             ' Every whitespace character is skipped, so the text "あ い" counts as

@@ -113,6 +113,8 @@ Namespace EpubValidation
                                           2360.0F,
                                           1040.0F)
 
+                    family.Dispose()
+
                 End Using
 
                 ' Encoding happens after the Graphics is disposed, so all drawing is already in
@@ -210,8 +212,9 @@ Namespace EpubValidation
         End Function
 
         ''' <summary>
-        ''' Works like DrawFittedColumn but with a fixed floor of 48 and regular weight. The column
-        ''' is anchored at its bottom: its top is bottom minus the measured length.
+        ''' Works like DrawFittedColumn but with a fixed floor of 48 and regular weight, drawing at
+        ''' the last size not below 48 when none fits. The column is anchored at its bottom: its
+        ''' top is bottom minus the measured length.
         ''' </summary>
         Private Shared Sub DrawBottomColumn(canvas As Graphics,
                                             text As String,
@@ -231,7 +234,7 @@ Namespace EpubValidation
 
                     Dim extent As TextExtent = MeasureColumn(canvas, text, columnFont)
 
-                    If extent.Width <= maxHeight OrElse fontSize <= 48.0F Then
+                    If extent.Width <= maxHeight OrElse fontSize - 2.0F < 48.0F Then
 
                         ' A length of 900 gives a top of 1460, so the text ends at 2360. The top
                         ' never goes above 120, so a column longer than 2240 extends below bottom.
