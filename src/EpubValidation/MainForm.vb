@@ -167,8 +167,13 @@ Friend NotInheritable Class ValidationReportForm
             End If
 
             ' UTF8Encoding(False) writes UTF-8 without a byte order mark, and an existing file of
-            ' that name is overwritten.
-            File.WriteAllText(dialog.FileName, reportTextBox.Text, New System.Text.UTF8Encoding(False))
+            ' that name is overwritten. A write error, such as a read-only target, is shown as a
+            ' warning.
+            Try
+                File.WriteAllText(dialog.FileName, reportTextBox.Text, New System.Text.UTF8Encoding(False))
+            Catch ex As Exception
+                MessageBox.Show(Me, ex.Message, StringTable.GetString478(), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            End Try
         End Using
     End Sub
 
