@@ -23,6 +23,13 @@ Namespace EpubValidation
         Private Const s_pageWidth As Integer = 1600
 
         ''' <summary>
+        ''' The typographic format that atoms are drawn with, keeping the width of spaces, so each
+        ''' atom is measured as wide as it is drawn.
+        ''' </summary>
+        Private Shared ReadOnly s_measureFormat As New StringFormat(StringFormat.GenericTypographic) With {
+            .FormatFlags = StringFormat.GenericTypographic.FormatFlags Or StringFormatFlags.MeasureTrailingSpaces}
+
+        ''' <summary>
         ''' One measured unit of a line: either a single text element with its font and size, or a
         ''' break marker with no font. The Font is shared with other atoms from the same run and is
         ''' owned by RenderParagraph's list, not by this object.
@@ -364,7 +371,9 @@ Namespace EpubValidation
                 End If
 
                 Dim m_measured As SizeF = canvas.MeasureString(m_atom,
-                                                               runFont)
+                                                               runFont,
+                                                               PointF.Empty,
+                                                               s_measureFormat)
                 ' The width is at least 1 pixel so zero-width elements still count, and the height
                 ' is at least the font's line spacing.
                 Dim atomWidth As Single = Math.Max(1.0F,
@@ -482,6 +491,11 @@ Namespace EpubValidation
                                 fontSize,
                                 style,
                                 GraphicsUnit.Pixel)
+
+            Finally
+
+                ' The font keeps its own handle, so the family is released once it is made.
+                family.Dispose()
 
             End Try
 
