@@ -112,13 +112,13 @@ Namespace EpubValidation
                 ' ResolveDocxNoteLabels can match body references against them at the end. A
                 ' failure in either part only adds a warning and drops that part's notes.
                 Try
-                    book.Notes.AddRange(LoadOpenXmlNotes(archive, Global.App.Strings.StringTable.aK(), Global.App.Strings.StringTable.dJ(), Global.App.Strings.StringTable.aL(), styleMap))
+                    book.Notes.AddRange(LoadOpenXmlNotes(archive, Global.App.Strings.StringTable.aK(), Global.App.Strings.StringTable.dJ(), Global.App.Strings.StringTable.aL(), styleMap, book.Warnings))
                 Catch ex As Exception
                     book.Warnings.Add(Global.App.Strings.StringTable.dK() + ex.Message)
                 End Try
 
                 Try
-                    book.Notes.AddRange(LoadOpenXmlNotes(archive, Global.App.Strings.StringTable.aM(), Global.App.Strings.StringTable.dL(), Global.App.Strings.StringTable.aN(), styleMap))
+                    book.Notes.AddRange(LoadOpenXmlNotes(archive, Global.App.Strings.StringTable.aM(), Global.App.Strings.StringTable.dL(), Global.App.Strings.StringTable.aN(), styleMap, book.Warnings))
                 Catch ex As Exception
                     book.Warnings.Add(Global.App.Strings.StringTable.dM() + ex.Message)
                 End Try
@@ -528,7 +528,7 @@ Namespace EpubValidation
         ''' note and which element name is iterated. Each notes part has its own relationships file,
         ''' so links inside notes resolve against that file and not the main document's.
         ''' </summary>
-        Private Shared Function LoadOpenXmlNotes(archive As ZipArchive, notesPath As String, notesRelationshipPath As String, noteKind As String, styleMap As Dictionary(Of String, StyleDefinition)) As List(Of DocxNote)
+        Private Shared Function LoadOpenXmlNotes(archive As ZipArchive, notesPath As String, notesRelationshipPath As String, noteKind As String, styleMap As Dictionary(Of String, StyleDefinition), warnings As List(Of String)) As List(Of DocxNote)
 
             Dim notes As New List(Of DocxNote)()
             Dim notesEntry As ZipArchiveEntry = archive.GetEntry(notesPath)
@@ -578,6 +578,9 @@ Namespace EpubValidation
                         ReadTableParagraphs(child, note.Paragraphs, styleMap, relationshipMap, hyperlinkTargetMap, noteParagraphFailureCount)
                     End If
                 Next
+                If noteParagraphFailureCount > 0 Then
+                    warnings.Add(Global.App.Strings.StringTable.dR() + noteParagraphFailureCount.ToString(CultureInfo.InvariantCulture) + Global.App.Strings.StringTable.aU())
+                End If
                 notes.Add(note)
             Next
             Return notes
@@ -681,10 +684,10 @@ Namespace EpubValidation
                 Dim relationshipId As String = If(rel.Attribute(Global.App.Strings.StringTable.BF()) Is Nothing, String.Empty, rel.Attribute(Global.App.Strings.StringTable.BF()).Value)
                 Dim target As String = If(rel.Attribute(Global.App.Strings.StringTable.eN()) Is Nothing, String.Empty, rel.Attribute(Global.App.Strings.StringTable.eN()).Value)
                 If String.IsNullOrWhiteSpace(relationshipId) OrElse String.IsNullOrWhiteSpace(target) Then Continue For
-                ' The target is prefixed with StringTable.BL() and normalized by NormalizeZipPath
-                ' so that a relative target becomes an entry path in the archive. A target with no
-                ' matching entry is skipped without a warning.
-                Dim entryPath As String = NormalizeZipPath(Global.App.Strings.StringTable.BL() + target)
+                ' A relative target is prefixed with StringTable.BL() and normalized by
+                ' NormalizeZipPath so that it becomes an entry path in the archive; an absolute
+                ' one already is. A target with no matching entry is skipped without a warning.
+                Dim entryPath As String = NormalizeZipPath(If(target.StartsWith(Global.App.Strings.StringTable.gG()), target, Global.App.Strings.StringTable.BL() + target))
                 Dim imageEntry As ZipArchiveEntry = archive.GetEntry(entryPath)
                 If imageEntry Is Nothing Then Continue For
                 ' The size check uses the entry's declared uncompressed length, so an oversized
