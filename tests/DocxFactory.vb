@@ -1,6 +1,10 @@
 Imports System.IO.Compression
 Imports System.Text
 
+' libgdiplus and Pango are not safe to draw with from several threads at once, so the test
+' classes, several of which render pages, run one after another.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Builds small Word packages in code for the tests: the parts that DocxBookReader reads (document,
 ''' styles, footnotes, endnotes, relationships, core properties and one PNG image).
