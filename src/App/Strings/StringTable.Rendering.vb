@@ -1,4 +1,4 @@
-' String table entries used by EpubValidation/DocxCharCounter.vb, EpubValidation/DocxRunFormatter.vb, EpubValidation/TextToVerticalEpub.TextImageRenderer.vb and EpubValidation/WordToVerticalEpub.DocxRenderer.vb.
+' String table entries used by EpubValidation/DocxCharCounter.vb, EpubValidation/DocxRunFormatter.vb, EpubValidation/TitlePageRenderer.vb and EpubValidation/ParagraphPageRenderer.vb.
 Namespace App.Strings
     Partial Friend NotInheritable Class StringTable
         Public Shared Function GetString47() As String
