@@ -11,7 +11,7 @@ Namespace EpubValidation
 ''' numeral conversion, ruby, underline, italic, bold and link wrappers.
 ''' </summary>
 Friend NotInheritable Class DocxRunFormatter
-    Private Shared ReadOnly NoteReferenceRegex As Regex = New Regex(StringTable.GetString548(), RegexOptions.Compiled Or RegexOptions.CultureInvariant)
+    Private Shared ReadOnly ShortAsciiTcyRegex As Regex = New Regex(StringTable.GetString548(), RegexOptions.Compiled Or RegexOptions.CultureInvariant)
     Private Shared ReadOnly NumberRegex As Regex = New Regex(StringTable.GetString549(), RegexOptions.Compiled Or RegexOptions.CultureInvariant)
     ''' <summary>
     ''' Ten entries indexed by digit value, zero first; entry 0 is also the whole result for "0".
@@ -29,76 +29,76 @@ Friend NotInheritable Class DocxRunFormatter
     ''' <summary>
     ''' Null becomes an empty string before HTML encoding.
     ''' </summary>
-    Public Shared Function EncodeHtml(ByVal n As String) As String
-        Return HtmlEncode(If(n, String.Empty))
+    Public Shared Function EncodeHtml(ByVal text As String) As String
+        Return HtmlEncode(If(text, String.Empty))
     End Function
 
     ''' <summary>
     ''' Numerals are converted before escaping, so converted text is encoded too. Carriage returns
     ''' are dropped and the text is split on line feeds, so "a" CR LF "b" becomes EncodeLine("a"),
-    ''' then GetString565, then EncodeLine("b"). Note wrapping applies only when isNoteReference is
-    ''' set and preserveTextTransform is not.
+    ''' then GetString565, then EncodeLine("b"). Tcy wrapping applies only when autoTcy is set
+    ''' and convertNumbersToKanji is not.
     ''' </summary>
-    Public Shared Function FormatText(ByVal n As String, ByVal isNoteReference As Boolean, ByVal preserveTextTransform As Boolean) As String
-        If String.IsNullOrEmpty(n) Then
+    Public Shared Function FormatText(ByVal value As String, ByVal autoTcy As Boolean, ByVal convertNumbersToKanji As Boolean) As String
+        If String.IsNullOrEmpty(value) Then
             Return String.Empty
         End If
 
-        Dim text As String = n
+        Dim text As String = value
 
-        If preserveTextTransform Then
+        If convertNumbersToKanji Then
             text = ToKanjiNumerals(text)
         End If
 
-        Dim lines As String() = text.Replace(ToChar(13).ToString(), String.Empty).
-                          Split(New Char() {ToChar(10)})
+        Dim lines As String() = text.Replace(vbCr, String.Empty).
+                          Split(New Char() {ControlChars.Lf})
 
         Dim builder As StringBuilder = New StringBuilder()
-        For m As Integer = 0 To lines.Length - 1
-            If m > 0 Then builder.Append(StringTable.GetString565())
-            builder.Append(EncodeLine(lines(m), isNoteReference AndAlso Not preserveTextTransform))
+        For lineIndex As Integer = 0 To lines.Length - 1
+            If lineIndex > 0 Then builder.Append(StringTable.GetString565())
+            builder.Append(EncodeLine(lines(lineIndex), autoTcy AndAlso Not convertNumbersToKanji))
         Next
 
         Return builder.ToString()
     End Function
 
     ''' <summary>
-    ''' Encodes the text between NoteReferenceRegex matches and puts each encoded match between
+    ''' Encodes the text between ShortAsciiTcyRegex matches and puts each encoded match between
     ''' GetString566 and GetString567. Matches are non-overlapping and in increasing order, so
     ''' position only moves forward and the tail after the last match is appended at the end.
     ''' </summary>
-    Private Shared Function EncodeLine(ByVal n As String, ByVal isNoteReference As Boolean) As String
-        If Not isNoteReference OrElse String.IsNullOrEmpty(n) Then
-            Return EncodeHtml(n)
+    Private Shared Function EncodeLine(ByVal line As String, ByVal autoTcy As Boolean) As String
+        If Not autoTcy OrElse String.IsNullOrEmpty(line) Then
+            Return EncodeHtml(line)
         End If
 
         Dim builder As StringBuilder = New StringBuilder()
         Dim position As Integer = 0
 
-        For Each noteMatch As Match In NoteReferenceRegex.Matches(n)
-            If noteMatch.Index > position Then
-                builder.Append(EncodeHtml(n.Substring(position, noteMatch.Index - position)))
+        For Each tcyMatch As Match In ShortAsciiTcyRegex.Matches(line)
+            If tcyMatch.Index > position Then
+                builder.Append(EncodeHtml(line.Substring(position, tcyMatch.Index - position)))
             End If
 
             builder.Append(StringTable.GetString566())
-            builder.Append(EncodeHtml(noteMatch.Value))
+            builder.Append(EncodeHtml(tcyMatch.Value))
             builder.Append(StringTable.GetString567())
-            position = noteMatch.Index + noteMatch.Length
+            position = tcyMatch.Index + tcyMatch.Length
         Next
 
-        If position < n.Length Then
-            builder.Append(EncodeHtml(n.Substring(position)))
+        If position < line.Length Then
+            builder.Append(EncodeHtml(line.Substring(position)))
         End If
 
         Return builder.ToString()
     End Function
 
-    Public Shared Function ToKanjiNumerals(ByVal n As String) As String
-        If String.IsNullOrEmpty(n) Then
-            Return n
+    Public Shared Function ToKanjiNumerals(ByVal text As String) As String
+        If String.IsNullOrEmpty(text) Then
+            Return text
         End If
 
-        Return NumberRegex.Replace(n, AddressOf ConvertMatch)
+        Return NumberRegex.Replace(text, AddressOf ConvertMatch)
     End Function
 
     Private Shared Function ConvertMatch(ByVal numberMatch As Match) As String
@@ -116,7 +116,7 @@ Friend NotInheritable Class DocxRunFormatter
     End Function
 
     Private Shared Function IsAsciiDigit(ByVal ch As Char) As Boolean
-        Return ch >= ChrW(48) AndAlso ch <= ChrW(57)
+        Return ch >= "0"c AndAlso ch <= "9"c
     End Function
 
     ''' <summary>
@@ -124,10 +124,10 @@ Friend NotInheritable Class DocxRunFormatter
     ''' offset from the first code point. No place-value units are added, and other characters pass
     ''' through unchanged.
     ''' </summary>
-    Private Shared Function ConvertFullWidthDigits(ByVal n As String) As String
-        Dim builder As New StringBuilder(n.Length)
+    Private Shared Function ConvertFullWidthDigits(ByVal digits As String) As String
+        Dim builder As New StringBuilder(digits.Length)
 
-        For Each ch As Char In n
+        For Each ch As Char In digits
             Dim code As Integer = ToInt32(ch)
             Dim first As Integer = ToInt32(ChrW(65296))
             Dim last As Integer = ToInt32(ChrW(65305))
@@ -146,10 +146,10 @@ Friend NotInheritable Class DocxRunFormatter
     ''' Shifts each character in that same ten-code-point range to the character at the same offset
     ''' from "0"c; other characters are kept.
     ''' </summary>
-    Private Shared Function ToHalfWidthDigits(ByVal n As String) As String
-        Dim sb As New StringBuilder(n.Length)
+    Private Shared Function ToHalfWidthDigits(ByVal digits As String) As String
+        Dim sb As New StringBuilder(digits.Length)
 
-        For Each ch As Char In n
+        For Each ch As Char In digits
             Dim code As Integer = ToInt32(ch)
 
             If (code >= ToInt32(ChrW(65296))) AndAlso (code <= ToInt32(ChrW(65305))) Then
@@ -168,34 +168,34 @@ Friend NotInheritable Class DocxRunFormatter
     ''' from the right. Each non-zero group is written by ConvertFourDigits, followed by the
     ''' LargeUnits entry for its position, and inserted in front; zero groups add nothing.
     ''' </summary>
-    Private Shared Function ConvertNumber(ByVal n As String) As String
-        If String.IsNullOrEmpty(n) Then
+    Private Shared Function ConvertNumber(ByVal digits As String) As String
+        If String.IsNullOrEmpty(digits) Then
             Return String.Empty
         End If
 
-        If n.Length > 1 AndAlso n(0) = "0"c Then
-            Return ConvertDigitByDigit(n)
+        If digits.Length > 1 AndAlso digits(0) = "0"c Then
+            Return ConvertDigitByDigit(digits)
         End If
 
-        If n.Length > LargeUnits.Length * 4 Then
-            Return ConvertDigitByDigit(n)
+        If digits.Length > LargeUnits.Length * 4 Then
+            Return ConvertDigitByDigit(digits)
         End If
 
         ' Only "0" can reach this test as all zeros, because longer all-zero strings start with a
         ' zero and were handled above.
-        If IsAllZeros(n) Then
+        If IsAllZeros(digits) Then
             Return StringTable.GetString550()
         End If
 
         Dim builder As StringBuilder = New StringBuilder()
         Dim unitIndex As Integer = 0
-        Dim endIndex As Integer = n.Length
+        Dim endIndex As Integer = digits.Length
 
         ' For "10010000", the low group "0000" is skipped and "1001" becomes GetString568, then
         ' DecimalDigits(1), then LargeUnits(1).
         Do While endIndex > 0
             Dim startIndex As Integer = Max(0, endIndex - 4)
-            Dim groupValue As Integer = Integer.Parse(n.Substring(startIndex, endIndex - startIndex), Globalization.CultureInfo.InvariantCulture)
+            Dim groupValue As Integer = Integer.Parse(digits.Substring(startIndex, endIndex - startIndex), Globalization.CultureInfo.InvariantCulture)
 
             If groupValue <> 0 Then
                 Dim groupText As String = ConvertFourDigits(groupValue)
@@ -209,8 +209,8 @@ Friend NotInheritable Class DocxRunFormatter
         Return builder.ToString()
     End Function
 
-    Private Shared Function IsAllZeros(ByVal n As String) As Boolean
-        For Each ch As Char In n
+    Private Shared Function IsAllZeros(ByVal digits As String) As Boolean
+        For Each ch As Char In digits
             If ch <> "0"c Then
                 Return False
             End If
@@ -219,10 +219,10 @@ Friend NotInheritable Class DocxRunFormatter
         Return True
     End Function
 
-    Private Shared Function ConvertDigitByDigit(ByVal n As String) As String
-        Dim builder As StringBuilder = New StringBuilder(n.Length)
+    Private Shared Function ConvertDigitByDigit(ByVal digits As String) As String
+        Dim builder As StringBuilder = New StringBuilder(digits.Length)
 
-        For Each ch As Char In n
+        For Each ch As Char In digits
             Dim digit As Integer = ToInt32(ch) - ToInt32("0"c)
 
             If (digit >= 0) AndAlso (digit <= 9) Then
@@ -241,11 +241,11 @@ Friend NotInheritable Class DocxRunFormatter
     ''' example, 2345 gives 2, GetString568, 3, GetString569, 4, GetString570, 5, and 1011 gives
     ''' GetString568, GetString570, 1.
     ''' </summary>
-    Private Shared Function ConvertFourDigits(ByVal n As Integer) As String
-        Dim thousands As Integer = n \ 1000
-        Dim hundreds As Integer = (n \ 100) Mod 10
-        Dim tens As Integer = (n \ 10) Mod 10
-        Dim ones As Integer = n Mod 10
+    Private Shared Function ConvertFourDigits(ByVal value As Integer) As String
+        Dim thousands As Integer = value \ 1000
+        Dim hundreds As Integer = (value \ 100) Mod 10
+        Dim tens As Integer = (value \ 10) Mod 10
+        Dim ones As Integer = value Mod 10
         Dim builder As StringBuilder = New StringBuilder()
 
         If thousands > 0 Then
@@ -285,7 +285,7 @@ Friend NotInheritable Class DocxRunFormatter
     ''' NoteReferenceId is set. Other runs go through FormatText and are wrapped from the inside out
     ''' in ruby, underline, italic, bold, then the link.
     ''' </summary>
-    Public Shared Function FormatRun(ByVal run As WordToVerticalEpub.DocxRun, ByVal isNoteReference As Boolean, ByVal preserveTextTransform As Boolean) As String
+    Public Shared Function FormatRun(ByVal run As WordToVerticalEpub.DocxRun, ByVal autoTcy As Boolean, ByVal convertNumbersToKanji As Boolean) As String
         If run Is Nothing Then
             Return String.Empty
         End If
@@ -301,9 +301,9 @@ Friend NotInheritable Class DocxRunFormatter
             Return StringTable.GetString572() & idAttribute & StringTable.GetString573() & EncodeHtml(run.NoteTargetId) & StringTable.GetString353() & EncodeHtml(label) & StringTable.GetString354()
         End If
 
-        ' The isNoteReference parameter only controls wrapping of note matches inside ordinary
-        ' text; it is separate from run.IsNoteReference.
-        Dim html As String = FormatText(run.Text, isNoteReference, preserveTextTransform)
+        ' The autoTcy parameter only controls tcy wrapping of short runs inside ordinary text;
+        ' it is separate from run.IsNoteReference.
+        Dim html As String = FormatText(run.Text, autoTcy, convertNumbersToKanji)
         ' Empty text returns nothing, so ruby, emphasis and links on an empty run are dropped.
         If String.IsNullOrEmpty(html) Then
             Return String.Empty
