@@ -67,12 +67,12 @@ Friend NotInheritable Class EpubConverter
         ' may become a reduced copy holding only body paragraphs, which is why the TOC and note
         ' steps below are given sourceBook.
         Dim sourceBook = DocxBookReader.ReadDocxBook(options.DocxPath)
-        Dim titlePageXhtml As Byte() = Nothing
-        Dim titleIntent As String = String.Empty
+        Dim titlePagePng As Byte() = Nothing
+        Dim titlePageLabel As String = String.Empty
         Dim bodyBook As DocxBook = sourceBook
 
         ' The two title-page modes are exclusive (ValidateForBuild rejects both together); with
-        ' neither, titlePageXhtml stays Nothing and no title-page entries are written.
+        ' neither, titlePagePng stays Nothing and no title-page entries are written.
         If options.UseWordFirstPageAsTitlePage Then
             progress?.Report(New ConversionProgress(18, StringTable.GetString224()))
             ' A count of zero or less means no first-page boundary is known, so there is nothing
@@ -84,10 +84,10 @@ Friend NotInheritable Class EpubConverter
             ' Example: with a count of 3 and 20 paragraphs, paragraphs 0 to 2 become the title
             ' image and label, and paragraphs 3 to 19 form the body.
             Dim titleParagraphs = sourceBook.Paragraphs.Take(sourceBook.FirstPageParagraphCount).ToList()
-            titlePageXhtml = ParagraphPageRenderer.RenderParagraphsPng(sourceBook.PageLayout, titleParagraphs, False)
+            titlePagePng = ParagraphPageRenderer.RenderParagraphsPng(sourceBook.PageLayout, titleParagraphs, False)
             ' Blank paragraphs are dropped before joining, so the label holds only visible text,
             ' joined with a separator from the table.
-            titleIntent = String.Join(StringTable.GetString108(), titleParagraphs.Select(Function(paragraph) paragraph.PlainText()).Where(Function(text) Not String.IsNullOrWhiteSpace(text)))
+            titlePageLabel = String.Join(StringTable.GetString108(), titleParagraphs.Select(Function(paragraph) paragraph.PlainText()).Where(Function(text) Not String.IsNullOrWhiteSpace(text)))
             ' The new book copies only PageLayout and the body paragraphs; the warning added below
             ' goes to sourceBook, whose warnings are the ones reported in the result.
             bodyBook = New DocxBook With {
@@ -117,15 +117,15 @@ Friend NotInheritable Class EpubConverter
                 displayAuthor = DocxRunFormatter.ToKanjiNumerals(displayAuthor)
             End If
 
-            titlePageXhtml = TitlePageRenderer.RenderTitlePng(displayTitle, displaySubtitle, displayAuthor)
-            ' titleIntent becomes the title, then a separator and the trimmed subtitle when one is
-            ' given, then another table separator and the author; it labels the title page in its
-            ' navigation page.
-            titleIntent = displayTitle
+            titlePagePng = TitlePageRenderer.RenderTitlePng(displayTitle, displaySubtitle, displayAuthor)
+            ' titlePageLabel becomes the title, then a separator and the trimmed subtitle when one
+            ' is given, then another table separator and the author; it becomes the alt text of
+            ' the title image on the title page.
+            titlePageLabel = displayTitle
             If Not String.IsNullOrWhiteSpace(displaySubtitle) Then
-                titleIntent &= StringTable.GetString108() & displaySubtitle.Trim()
+                titlePageLabel &= StringTable.GetString108() & displaySubtitle.Trim()
             End If
-            titleIntent &= StringTable.GetString228() & displayAuthor
+            titlePageLabel &= StringTable.GetString228() & displayAuthor
         End If
 
         progress?.Report(New ConversionProgress(25, StringTable.GetString229()))
@@ -151,7 +151,7 @@ Friend NotInheritable Class EpubConverter
         Dim backupPath = String.Empty
 
         Try
-            CreateEpubFile(temporaryPath, options, sections, tocEntries, titlePageXhtml, titleIntent, noteSections)
+            CreateEpubFile(temporaryPath, options, sections, tocEntries, titlePagePng, titlePageLabel, noteSections)
             progress?.Report(New ConversionProgress(82, StringTable.GetString233()))
 
             ' The package is checked before the output path is touched, so an invalid build never
@@ -508,7 +508,7 @@ Friend NotInheritable Class EpubConverter
         Next
 
         ' With no usable headings, one level-1 entry points at the first section file with no
-        ' anchor, so the TOC and NCX are never empty while sections exist.
+        ' anchor, so the TOC page and navigation document are never empty while sections exist.
         If entries.Count = 0 AndAlso sections.Count > 0 Then
             entries.Add(New EpubTocEntry() With {
                 .Title = sections(0).Title,
@@ -687,29 +687,30 @@ Friend NotInheritable Class EpubConverter
     ''' book id and modified time are fresh on every run, so two conversions of the same document
     ''' get different identifiers.
     ''' </summary>
-    Private Shared Sub CreateEpubFile(encodedFilePath As String, options As ConversionOptions, sections As List(Of EpubSection), tocEntries As List(Of EpubTocEntry), titlePageXhtml As Byte(), titleIntent As String, noteSections As List(Of DocxNote))
+    Private Shared Sub CreateEpubFile(epubPath As String, options As ConversionOptions, sections As List(Of EpubSection), tocEntries As List(Of EpubTocEntry), titlePagePng As Byte(), titlePageLabel As String, noteSections As List(Of DocxNote))
         Dim bookId = StringTable.GetString275() & Guid.NewGuid().ToString()
         Dim modified = DateTime.UtcNow.ToString(StringTable.GetString276(), System.Globalization.CultureInfo.InvariantCulture)
 
         ' FileMode.CreateNew throws if the file exists, so nothing is overwritten here. Disposing
         ' the archive writes the zip central directory, so the file is complete only after both
         ' Using blocks end, before EpubValidator reads it.
-        Using outputStream As New FileStream(encodedFilePath, FileMode.CreateNew, FileAccess.ReadWrite, FileShare.None)
+        Using outputStream As New FileStream(epubPath, FileMode.CreateNew, FileAccess.ReadWrite, FileShare.None)
             Using archive As New ZipArchive(outputStream, ZipArchiveMode.Create, leaveOpen:=False)
                 ' Written first and uncompressed; its position and storage are fixed by the order
                 ' of these calls, so it must stay the first entry.
                 WriteTextEntry(archive, StringTable.GetString277(), StringTable.GetString278(), CompressionLevel.NoCompression)
                 WriteTextEntry(archive, StringTable.GetString279(), GetContainerXml(), CompressionLevel.Optimal)
-                WriteTextEntry(archive, StringTable.GetString280(), GetNavigationXhtml(), CompressionLevel.Optimal)
+                WriteTextEntry(archive, StringTable.GetString280(), GetStyleSheet(), CompressionLevel.Optimal)
                 ' The title page is written only for non-empty bytes; the same test is passed to
                 ' GetPackageDocument so archive and manifest agree.
-                If titlePageXhtml IsNot Nothing AndAlso titlePageXhtml.Length > 0 Then
-                    WriteBinaryEntry(archive, StringTable.GetString281(), titlePageXhtml, CompressionLevel.Optimal)
-                    WriteTextEntry(archive, StringTable.GetString282(), GetTitlePageNavigationXhtml(options, titleIntent), CompressionLevel.Optimal)
+                If titlePagePng IsNot Nothing AndAlso titlePagePng.Length > 0 Then
+                    WriteBinaryEntry(archive, StringTable.GetString281(), titlePagePng, CompressionLevel.Optimal)
+                    WriteTextEntry(archive, StringTable.GetString282(), GetTitlePageXhtml(options, titlePageLabel), CompressionLevel.Optimal)
                 End If
 
-                ' The NCX is always written; when the TOC option is off its entry list is empty.
-                WriteTextEntry(archive, StringTable.GetString283(), GetNcx(options, tocEntries), CompressionLevel.Optimal)
+                ' The navigation document is always written; when the TOC option is off its entry
+                ' list is empty.
+                WriteTextEntry(archive, StringTable.GetString283(), GetNavXhtml(options, tocEntries), CompressionLevel.Optimal)
                 ' The TOC page is written only with the heading TOC option, the same option that
                 ' adds it to the manifest and spine.
                 If options.CreateTocFromHeading1 Then
@@ -737,7 +738,7 @@ Friend NotInheritable Class EpubConverter
                 ' The cover is copied before the package document because its manifest item is
                 ' needed there; the package document goes last because it lists everything else.
                 Dim coverEntry = AddCoverEntry(archive, options.CoverPath)
-                WriteTextEntry(archive, StringTable.GetString288(), GetPackageDocument(options, sections, imageEntries, bookId, modified, coverEntry, titlePageXhtml IsNot Nothing AndAlso titlePageXhtml.Length > 0, noteSections), CompressionLevel.Optimal)
+                WriteTextEntry(archive, StringTable.GetString288(), GetPackageDocument(options, sections, imageEntries, bookId, modified, coverEntry, titlePagePng IsNot Nothing AndAlso titlePagePng.Length > 0, noteSections), CompressionLevel.Optimal)
             End Using
         End Using
     End Sub
@@ -770,10 +771,10 @@ Friend NotInheritable Class EpubConverter
     End Function
 
     ''' <summary>
-    ''' Returns a fixed navigation document assembled line by line from the table, ending with a
+    ''' Returns a fixed style sheet assembled line by line from the table, ending with a
     ''' trailing newline; one table line is used twice, and nothing depends on the book.
     ''' </summary>
-    Private Shared Function GetNavigationXhtml() As String
+    Private Shared Function GetStyleSheet() As String
         Return StringTable.GetString295() & Environment.NewLine &
                StringTable.GetString296() & Environment.NewLine &
                StringTable.GetString297() & Environment.NewLine &
@@ -823,16 +824,16 @@ Friend NotInheritable Class EpubConverter
 
     ''' <summary>
     ''' Builds the page written next to the title page bytes: the shared page head with the book
-    ''' title and a type value, then a body labeled with titleIntent, or with the plain title when
-    ''' titleIntent is blank; the label is HTML-encoded.
+    ''' title and a type value, then a body labeled with titlePageLabel, or with the plain title
+    ''' when titlePageLabel is blank; the label is HTML-encoded.
     ''' </summary>
-    Private Shared Function GetTitlePageNavigationXhtml(options As ConversionOptions, titleIntent As String) As String
+    Private Shared Function GetTitlePageXhtml(options As ConversionOptions, titlePageLabel As String) As String
         Dim builder As New StringBuilder()
-        AppendSimpleNavigation(builder, options.Title, StringTable.GetString339())
+        AppendXhtmlHead(builder, options.Title, StringTable.GetString339())
         builder.AppendLine(StringTable.GetString340())
         builder.AppendLine(StringTable.GetString341())
-        Dim navigationLabel = If(String.IsNullOrWhiteSpace(titleIntent), options.Title, titleIntent)
-        builder.Append(StringTable.GetString342()).Append(DocxRunFormatter.EncodeHtml(navigationLabel)).AppendLine(StringTable.GetString343())
+        Dim imageAltText = If(String.IsNullOrWhiteSpace(titlePageLabel), options.Title, titlePageLabel)
+        builder.Append(StringTable.GetString342()).Append(DocxRunFormatter.EncodeHtml(imageAltText)).AppendLine(StringTable.GetString343())
         builder.AppendLine(StringTable.GetString344())
         builder.AppendLine(StringTable.GetString345())
         builder.AppendLine(StringTable.GetString346())
@@ -845,7 +846,7 @@ Friend NotInheritable Class EpubConverter
     ''' </summary>
     Private Shared Function GetTocXhtml(options As ConversionOptions, tocEntries As List(Of EpubTocEntry)) As String
         Dim builder As New StringBuilder()
-        AppendSimpleNavigation(builder, StringTable.GetString56(), Nothing)
+        AppendXhtmlHead(builder, StringTable.GetString56(), Nothing)
         builder.AppendLine(StringTable.GetString347())
         builder.AppendLine(StringTable.GetString348())
         AppendTocList(builder, BuildTocTree(tocEntries), options)
@@ -877,8 +878,8 @@ Friend NotInheritable Class EpubConverter
 
     ''' <summary>
     ''' Writes one entry as a link to its href, then its children. The title goes through FormatText
-    ''' with both formatting options, unlike GetNcx, which applies only kanji numerals and encodes
-    ''' plain text.
+    ''' with both formatting options, unlike GetNavXhtml, which applies only kanji numerals and
+    ''' encodes plain text.
     ''' </summary>
     Private Shared Sub AppendTocNode(builder As StringBuilder, node As TocNode, options As ConversionOptions)
         builder.Append(StringTable.GetString352()).Append(DocxRunFormatter.EncodeHtml(node.Entry.Href)).Append(StringTable.GetString353())
@@ -895,7 +896,7 @@ Friend NotInheritable Class EpubConverter
     ''' </summary>
     Private Shared Function GetVerticalXhtml(section As EpubSection, options As ConversionOptions) As String
         Dim builder As New StringBuilder()
-        AppendSimpleNavigation(builder, section.Title, Nothing)
+        AppendXhtmlHead(builder, section.Title, Nothing)
         builder.AppendLine(StringTable.GetString356())
 
         For Each paragraph In section.Paragraphs
@@ -1015,7 +1016,7 @@ Friend NotInheritable Class EpubConverter
     ''' </summary>
     Private Shared Function GetNotesXhtml(noteSections As List(Of DocxNote), options As ConversionOptions) As String
         Dim builder As New StringBuilder()
-        AppendSimpleNavigation(builder, StringTable.GetString377(), Nothing)
+        AppendXhtmlHead(builder, StringTable.GetString377(), Nothing)
         builder.AppendLine(StringTable.GetString378())
 
         Dim footnotes = noteSections.Where(Function(note) note.Kind.Equals(StringTable.GetString74(), StringComparison.OrdinalIgnoreCase)).ToList()
@@ -1099,7 +1100,7 @@ Friend NotInheritable Class EpubConverter
     ''' type attribute added only when epubType is non-blank, and the encoded title; callers then
     ''' add their own body.
     ''' </summary>
-    Private Shared Sub AppendSimpleNavigation(builder As StringBuilder, title As String, Optional epubType As String = Nothing)
+    Private Shared Sub AppendXhtmlHead(builder As StringBuilder, title As String, Optional epubType As String = Nothing)
         builder.AppendLine(StringTable.GetString289())
         builder.AppendLine(StringTable.GetString392())
         builder.Append(StringTable.GetString393())
@@ -1115,10 +1116,10 @@ Friend NotInheritable Class EpubConverter
     End Sub
 
     ''' <summary>
-    ''' Builds the NCX from options.Title (encoded, without kanji conversion) and the same tree the
-    ''' TOC page uses.
+    ''' Builds the navigation document from options.Title (encoded, without kanji conversion) and
+    ''' the same tree the TOC page uses.
     ''' </summary>
-    Private Shared Function GetNcx(options As ConversionOptions, tocEntries As List(Of EpubTocEntry)) As String
+    Private Shared Function GetNavXhtml(options As ConversionOptions, tocEntries As List(Of EpubTocEntry)) As String
         Dim builder As New StringBuilder()
         builder.AppendLine(StringTable.GetString289())
         builder.AppendLine(StringTable.GetString392())
@@ -1127,7 +1128,7 @@ Friend NotInheritable Class EpubConverter
         builder.AppendLine(StringTable.GetString397())
         builder.AppendLine(StringTable.GetString402())
         builder.AppendLine(StringTable.GetString403())
-        AppendNcxNavigationList(builder, BuildTocTree(tocEntries), options)
+        AppendNavList(builder, BuildTocTree(tocEntries), options)
         builder.AppendLine(StringTable.GetString404())
         builder.AppendLine(StringTable.GetString405())
         Return builder.ToString()
@@ -1137,7 +1138,7 @@ Friend NotInheritable Class EpubConverter
     ''' Recursive: each level opens with the same table line, unlike AppendTocList. Labels are
     ''' encoded plain text, with kanji numerals applied only when that option is on.
     ''' </summary>
-    Private Shared Sub AppendNcxNavigationList(builder As StringBuilder, nodes As List(Of TocNode), options As ConversionOptions)
+    Private Shared Sub AppendNavList(builder As StringBuilder, nodes As List(Of TocNode), options As ConversionOptions)
         builder.AppendLine(StringTable.GetString351())
         For Each node In nodes
             builder.Append(StringTable.GetString406()).Append(DocxRunFormatter.EncodeHtml(node.Entry.Href)).Append(StringTable.GetString353())
@@ -1148,7 +1149,7 @@ Friend NotInheritable Class EpubConverter
 
             builder.Append(DocxRunFormatter.EncodeHtml(displayTitle)).Append(StringTable.GetString354())
             If node.Children.Count > 0 Then
-                AppendNcxNavigationList(builder, node.Children, options)
+                AppendNavList(builder, node.Children, options)
             End If
 
             builder.AppendLine(StringTable.GetString355())
@@ -1331,7 +1332,7 @@ Friend NotInheritable Class EpubConverter
 
     ''' <summary>
     ''' One TOC entry with its nested children, built by BuildTocTree and read by both the TOC page
-    ''' and the NCX.
+    ''' and the navigation document.
     ''' </summary>
     Private NotInheritable Class TocNode
         Public Sub New(tocEntry As EpubTocEntry)
