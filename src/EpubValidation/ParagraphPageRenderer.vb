@@ -36,16 +36,16 @@ Namespace EpubValidation
         ''' </summary>
         Private NotInheritable Class LayoutRun
 
-            Public Sub New(m_text As String,
-                   m_font As Font,
-                   m_width As Single,
-                   m_height As Single,
-                   m_isBreak As Boolean)
-                Text = m_text
-                Font = m_font
-                Width = m_width
-                Height = m_height
-                IsBreak = m_isBreak
+            Public Sub New(text As String,
+                   font As Font,
+                   width As Single,
+                   height As Single,
+                   isBreak As Boolean)
+                Me.Text = text
+                Me.Font = font
+                Me.Width = width
+                Me.Height = height
+                Me.IsBreak = isBreak
             End Sub
 
             Public Property Text As String
@@ -238,18 +238,18 @@ Namespace EpubValidation
                 Dim cursorY As Single = top
                 Dim consumed As Single = 0.0F
 
-                For m_lineIndex As Integer = 0 To lines.Count - 1
+                For lineIndex As Integer = 0 To lines.Count - 1
 
-                    Dim line As List(Of LayoutRun) = lines(m_lineIndex)
+                    Dim line As List(Of LayoutRun) = lines(lineIndex)
 
                     ' An empty line comes from a leading break or two breaks in a row. It advances
                     ' by the same height an empty paragraph uses.
                     If line.Count = 0 Then
 
-                        Dim m_emptyHeight As Single = Math.Max(20.0F, PointsToPixels(paragraph.DefaultFontSizePoints * 1.25F, scale))
+                        Dim emptyHeight As Single = Math.Max(20.0F, PointsToPixels(paragraph.DefaultFontSizePoints * 1.25F, scale))
 
-                        cursorY += m_emptyHeight
-                        consumed += m_emptyHeight
+                        cursorY += emptyHeight
+                        consumed += emptyHeight
 
                         Continue For
 
@@ -276,7 +276,7 @@ Namespace EpubValidation
 
                     ' Only the first line gets the first-line indent; a negative value shifts it
                     ' left of lineLeft.
-                    Dim indent As Single = If(m_lineIndex = 0,
+                    Dim indent As Single = If(lineIndex = 0,
                                               firstIndent,
                                               0.0F)
                     Dim startX As Single = lineLeft + indent
@@ -360,28 +360,28 @@ Namespace EpubValidation
 
             While elements.MoveNext()
 
-                Dim m_atom As String = CType(elements.Current,
+                Dim atomText As String = CType(elements.Current,
                                              String)
 
-                If m_atom = Convert.ToChar(10).ToString() OrElse m_atom = Convert.ToChar(13).ToString() Then
+                If atomText = vbLf OrElse atomText = vbCr Then
 
                     atoms.Add(LayoutRun.CreateLineBreak())
                     Continue While
 
                 End If
 
-                Dim m_measured As SizeF = canvas.MeasureString(m_atom,
+                Dim measured As SizeF = canvas.MeasureString(atomText,
                                                                runFont,
                                                                PointF.Empty,
                                                                s_measureFormat)
                 ' The width is at least 1 pixel so zero-width elements still count, and the height
                 ' is at least the font's line spacing.
                 Dim atomWidth As Single = Math.Max(1.0F,
-                                                   m_measured.Width)
+                                                   measured.Width)
                 Dim atomHeight As Single = Math.Max(CSng(runFont.Height),
-                                                    m_measured.Height)
+                                                    measured.Height)
 
-                atoms.Add(New LayoutRun(m_atom,
+                atoms.Add(New LayoutRun(atomText,
                                         runFont,
                                         atomWidth,
                                         atomHeight,
@@ -516,14 +516,14 @@ Namespace EpubValidation
 
             End If
 
-            Dim m_fallbackCandidates As String() = New String() {StringTable.GetString853(),
+            Dim fallbackCandidates As String() = New String() {StringTable.GetString853(),
                 StringTable.GetString854(),
                 StringTable.GetString855(),
                 StringTable.GetString856(),
                 StringTable.GetString897(),
                 StringTable.GetString898()}
 
-            For Each candidate As String In m_fallbackCandidates
+            For Each candidate As String In fallbackCandidates
 
                 Try
                     Return New FontFamily(candidate)

@@ -22,12 +22,12 @@ Namespace EpubValidation
         Private Const s_pageHeight As Integer = 2560
 
         ''' <summary>
-        ''' Result of MeasureColumn. Width holds the summed vertical advance of every element, which
-        ''' is the column's length down the page, not a horizontal size.
+        ''' Result of MeasureColumn. Length holds the summed vertical advance of every element, which
+        ''' is the column's length down the page.
         ''' </summary>
         Private Structure TextExtent
 
-            Public Width As Single
+            Public Length As Single
 
         End Structure
 
@@ -189,7 +189,7 @@ Namespace EpubValidation
 
                     Dim extent As TextExtent = MeasureColumn(canvas, text, columnFont)
 
-                    If extent.Width <= maxHeight OrElse fontSize <= minSize Then
+                    If extent.Length <= maxHeight OrElse fontSize <= minSize Then
 
                         Call DrawColumn(canvas,
                                         text,
@@ -234,11 +234,11 @@ Namespace EpubValidation
 
                     Dim extent As TextExtent = MeasureColumn(canvas, text, columnFont)
 
-                    If extent.Width <= maxHeight OrElse fontSize - 2.0F < 48.0F Then
+                    If extent.Length <= maxHeight OrElse fontSize - 2.0F < 48.0F Then
 
                         ' A length of 900 gives a top of 1460, so the text ends at 2360. The top
                         ' never goes above 120, so a column longer than 2240 extends below bottom.
-                        Dim top As Single = Math.Max(120.0F, bottom - extent.Width)
+                        Dim top As Single = Math.Max(120.0F, bottom - extent.Length)
 
                         Call DrawColumn(canvas,
                                         text,
@@ -304,7 +304,7 @@ Namespace EpubValidation
             End While
 
             Return New TextExtent() With {
-                .Width = total
+                .Length = total
             }
 
         End Function

@@ -41,7 +41,7 @@ Public NotInheritable Class DocxParagraph
 
             ' Only character code 10 is removed here; carriage returns and other whitespace inside
             ' the text are kept.
-            sb.Append(run.Text.Replace(Convert.ToChar(&HA).ToString(), String.Empty))
+            sb.Append(run.Text.Replace(vbLf, String.Empty))
         Next
 
         Return sb.ToString().Trim()
