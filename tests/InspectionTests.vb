@@ -75,7 +75,7 @@ Public Class InspectionTests
     Public Sub ReportsBrokenPackageUnderItsSeverity(entryName As String, find As String, replacement As String, message As String, isError As Boolean)
         Dim report = EpubInspector.Validate(book.Broken(entryName, find, replacement))
 
-        Dim severity = If(isError, ChoiceKind.Secondary, ChoiceKind.Primary)
+        Dim severity = If(isError, IssueSeverity.Secondary, IssueSeverity.Primary)
         Assert.Contains(report.Issues, Function(issue) issue.Severity = severity AndAlso issue.Message.StartsWith(message, StringComparison.Ordinal))
         Assert.Equal(isError, report.HasBlockingErrors)
     End Sub
@@ -85,7 +85,7 @@ Public Class InspectionTests
         Dim report = EpubInspector.Validate(Path.Combine(book.Folder, "none.epub"))
 
         Dim issue = Assert.Single(report.Issues)
-        Assert.Equal(ChoiceKind.Secondary, issue.Severity)
+        Assert.Equal(IssueSeverity.Secondary, issue.Severity)
         Assert.Equal("EPUBファイルが見つかりません。", issue.Message)
     End Sub
 

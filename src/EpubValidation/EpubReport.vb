@@ -2,10 +2,10 @@ Option Strict On
 Option Explicit On
 
 Namespace EpubValidation
-    ''' <summary>依存関係チェックで出力する1行分の報告です。</summary>
+    ''' <summary>EPUBの検査で出力する1行分の報告です。</summary>
     Friend NotInheritable Class ValidationIssue
         ''' <summary>報告の重大度です。</summary>
-        Public Property Severity As ChoiceKind
+        Public Property Severity As IssueSeverity
         ''' <summary>利用者向けのメッセージです。</summary>
         Public Property Message As String = String.Empty
     End Class
@@ -43,11 +43,11 @@ Namespace EpubValidation
         Public ReadOnly Property ErrorCount As Integer
             Get
                 ' Counts by scanning Issues on every read, so the value always matches the list.
-                ' This getter counts entries whose Severity is ChoiceKind.Secondary, and both
+                ' This getter counts entries whose Severity is IssueSeverity.Secondary, and both
                 ' BuildSummary and HasBlockingErrors rely on it.
                 Dim count As Integer = 0
                 For Each issue As ValidationIssue In Issues
-                    If issue.Severity = ChoiceKind.Secondary Then
+                    If issue.Severity = IssueSeverity.Secondary Then
                         count = count + 1
                     End If
                 Next
@@ -58,11 +58,11 @@ Namespace EpubValidation
         ''' <summary>警告件数です。</summary>
         Public ReadOnly Property WarningCount As Integer
             Get
-                ' Same scan as ErrorCount, here counting ChoiceKind.Primary entries. BuildSummary
+                ' Same scan as ErrorCount, here counting IssueSeverity.Primary entries. BuildSummary
                 ' adds an extra line after the verdict when this is non-zero.
                 Dim count As Integer = 0
                 For Each issue As ValidationIssue In Issues
-                    If issue.Severity = ChoiceKind.Primary Then
+                    If issue.Severity = IssueSeverity.Primary Then
                         count = count + 1
                     End If
                 Next
@@ -73,11 +73,11 @@ Namespace EpubValidation
         ''' <summary>情報件数です。</summary>
         Public ReadOnly Property InfoCount As Integer
             Get
-                ' Same scan again, for ChoiceKind.None entries. An empty Issues list gives zero
+                ' Same scan again, for IssueSeverity.None entries. An empty Issues list gives zero
                 ' for all three counts.
                 Dim count As Integer = 0
                 For Each issue As ValidationIssue In Issues
-                    If issue.Severity = ChoiceKind.None Then
+                    If issue.Severity = IssueSeverity.None Then
                         count = count + 1
                     End If
                 Next
@@ -88,31 +88,31 @@ Namespace EpubValidation
         ''' <summary>致命的な問題があるかどうかです。</summary>
         Public ReadOnly Property HasBlockingErrors As Boolean
             Get
-                ' True as soon as one ChoiceKind.Secondary entry exists, because it derives
+                ' True as soon as one IssueSeverity.Secondary entry exists, because it derives
                 ' directly from ErrorCount.
                 Return ErrorCount > 0
             End Get
         End Property
 
-        ''' <summary>重大度 ChoiceKind.None の報告行を追加します。</summary>
+        ''' <summary>重大度 IssueSeverity.None の報告行を追加します。</summary>
         Public Sub AddError(message As String)
             ' Each of the three public adders only picks a severity and passes the message to
             ' AddIssue, so the blank filtering and trimming apply to all of them.
-            Me.AddIssue(ChoiceKind.None, message)
+            Me.AddIssue(IssueSeverity.None, message)
         End Sub
 
-        ''' <summary>重大度 ChoiceKind.Primary の報告行を追加します。</summary>
+        ''' <summary>重大度 IssueSeverity.Primary の報告行を追加します。</summary>
         Public Sub AddWarning(message As String)
-            Me.AddIssue(ChoiceKind.Primary, message)
+            Me.AddIssue(IssueSeverity.Primary, message)
         End Sub
 
-        ''' <summary>重大度 ChoiceKind.Secondary の報告行を追加します。</summary>
+        ''' <summary>重大度 IssueSeverity.Secondary の報告行を追加します。</summary>
         Public Sub AddInfo(message As String)
-            Me.AddIssue(ChoiceKind.Secondary, message)
+            Me.AddIssue(IssueSeverity.Secondary, message)
         End Sub
 
         ''' <summary>空でない報告行を追加します。</summary>
-        Private Sub AddIssue(severity As ChoiceKind, message As String)
+        Private Sub AddIssue(severity As IssueSeverity, message As String)
             ' Null, empty or whitespace-only messages are dropped silently, so no blank report
             ' line is ever stored. Kept messages are trimmed, e.g. "  missing file " is stored as
             ' "missing file". Duplicates are not merged.
@@ -176,14 +176,14 @@ Namespace EpubValidation
 
             ' Groups are written in the order Secondary, Primary, None. A group with no entries
             ' produces no heading and no blank line.
-            AppendIssues(builder, ChoiceKind.Secondary, App.Strings.StringTable.GetString728())
-            AppendIssues(builder, ChoiceKind.Primary, App.Strings.StringTable.GetString729())
-            AppendIssues(builder, ChoiceKind.None, App.Strings.StringTable.GetString730())
+            AppendIssues(builder, IssueSeverity.Secondary, App.Strings.StringTable.GetString728())
+            AppendIssues(builder, IssueSeverity.Primary, App.Strings.StringTable.GetString729())
+            AppendIssues(builder, IssueSeverity.None, App.Strings.StringTable.GetString730())
             Return builder.ToString()
         End Function
 
         ''' <summary>指定した重大度の報告行をまとめて追加します。</summary>
-        Private Sub AppendIssues(builder As Text.StringBuilder, severity As ChoiceKind, heading As String)
+        Private Sub AppendIssues(builder As Text.StringBuilder, severity As IssueSeverity, heading As String)
             ' The heading is written just before the first matching issue, and issues keep their
             ' insertion order within the group. The trailing blank line is added only when at
             ' least one line was written, so empty severities leave no trace in the summary.

@@ -1,7 +1,7 @@
 Namespace EpubValidation
-    Friend Enum ChoiceKind As Integer
+    Friend Enum IssueSeverity As Integer
         ''' <summary>
-        ''' Zero value, so an unassigned ChoiceKind variable or field defaults to None.
+        ''' Zero value, so an unassigned IssueSeverity variable or field defaults to None.
         ''' </summary>
         None = 0
         Primary = 1
