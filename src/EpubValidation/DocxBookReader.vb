@@ -1306,10 +1306,10 @@ Namespace EpubValidation
                 ElseIf child.Name = WordMlNs + Global.App.Strings.StringTable.fZ() Then
                     If Not GetWordAttributeValue(child, WordMlNs + Global.App.Strings.StringTable.eT()).Equals( _
                         Global.App.Strings.StringTable.gB(), StringComparison.OrdinalIgnoreCase) Then
-                        sb.Append(Convert.ToChar(10))
+                        sb.Append(ControlChars.Lf)
                     End If
                 ElseIf child.Name = WordMlNs + Global.App.Strings.StringTable.gC() Then
-                    sb.Append(Convert.ToChar(10))
+                    sb.Append(ControlChars.Lf)
                 ElseIf child.Name = WordMlNs + Global.App.Strings.StringTable.gE() Then
                     sb.Append(Global.App.Strings.StringTable.gF())
                 ElseIf child.Name = WordMlNs + Global.App.Strings.StringTable.gH() Then

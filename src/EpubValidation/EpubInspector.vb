@@ -461,7 +461,7 @@ Friend NotInheritable Class EpubInspector
 
                     ' Splits on spaces and tabs, unlike ContainsToken and HasToken, which split on
                     ' spaces only.
-                    Dim typeTokens As String() = typeValue.Split({" "c, Convert.ToChar(9)}, StringSplitOptions.RemoveEmptyEntries)
+                    Dim typeTokens As String() = typeValue.Split({" "c, ControlChars.Tab}, StringSplitOptions.RemoveEmptyEntries)
 
                     If typeTokens.Any(Function(token) token.Equals(StringTable.GetString980(), StringComparison.OrdinalIgnoreCase)) Then
                         result.NoteReferenceCount += 1
@@ -600,8 +600,8 @@ Friend NotInheritable Class EpubInspector
             Return StringTable.GetString444()
         End If
 
-        Dim normalized As String = rawText.Replace(Convert.ToChar(13).ToString(), StringTable.BC())
-        normalized = normalized.Replace(Convert.ToChar(10).ToString(), StringTable.BC())
+        Dim normalized As String = rawText.Replace(vbCr, StringTable.BC())
+        normalized = normalized.Replace(vbLf, StringTable.BC())
 
         ' Replace runs repeatedly because one pass can leave new occurrences formed from the
         ' replacements. The loop only ends if BC() does not itself rebuild GetString799.

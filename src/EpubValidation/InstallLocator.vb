@@ -267,7 +267,7 @@ Friend NotInheritable Class InstallLocator
         End If
 
         Try
-            Dim fullPath As String = Path.GetFullPath(codeText.Trim().Trim(ChrW(34)))
+            Dim fullPath As String = Path.GetFullPath(codeText.Trim().Trim(ControlChars.Quote))
 
             If File.Exists(fullPath) AndAlso String.Equals(Path.GetExtension(fullPath), StringTable.GetString460(), StringComparison.OrdinalIgnoreCase) Then
                 Return fullPath
