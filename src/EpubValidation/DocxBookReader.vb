@@ -95,15 +95,15 @@ Namespace EpubValidation
                 Catch ex As Exception
                     book.Warnings.Add(Global.App.Strings.StringTable.aI() + ex.Message)
                 End Try
-                Dim relationshipMap As Dictionary(Of String, DocxImage) = New Dictionary(Of String, DocxImage)(StringComparer.OrdinalIgnoreCase)
+                Dim imageMap As Dictionary(Of String, DocxImage) = New Dictionary(Of String, DocxImage)(StringComparer.OrdinalIgnoreCase)
                 Try
-                    relationshipMap = LoadEmbeddedImageMap(archive, book.Warnings)
+                    imageMap = LoadEmbeddedImageMap(archive, book.Warnings)
                 Catch ex As Exception
                     book.Warnings.Add(Global.App.Strings.StringTable.dH() + ex.Message)
                 End Try
                 Dim hyperlinkTargetMap As Dictionary(Of String, String) = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
                 Try
-                    hyperlinkTargetMap = LoadRelationshipTargetMap(archive, Global.App.Strings.StringTable.aJ())
+                    hyperlinkTargetMap = LoadHyperlinkTargetMap(archive, Global.App.Strings.StringTable.aJ())
                 Catch ex As Exception
                     book.Warnings.Add(Global.App.Strings.StringTable.dI() + ex.Message)
                 End Try
@@ -164,23 +164,23 @@ Namespace EpubValidation
                     Dim expectedWordEndnoteReferenceCount As Integer = _
                         bodyEl.Descendants(WordMlNs + Global.App.Strings.StringTable.aR()).ToList().Count
                     ' The hyperlink count adds every element named by StringTable.dQ() to those
-                    ' StringTable.aS() elements whose Bc() attribute contains the GetString899()
+                    ' StringTable.aS() elements whose eE() attribute contains the GetString899()
                     ' text in any letter case. Each matching element counts once, however many
                     ' runs it contains.
                     Dim expectedHyperlinkCount As Integer = _
                         bodyEl.Descendants(WordMlNs + Global.App.Strings.StringTable.dQ()).ToList().Count + _
-                        bodyEl.Descendants(WordMlNs + Global.App.Strings.StringTable.aS()).Where(Function(hyperlink As XElement) _
-                            GetWordAttributeValue(hyperlink, WordMlNs + Global.App.Strings.StringTable.eE()).IndexOf( _
+                        bodyEl.Descendants(WordMlNs + Global.App.Strings.StringTable.aS()).Where(Function(simpleField As XElement) _
+                            GetWordAttributeValue(simpleField, WordMlNs + Global.App.Strings.StringTable.eE()).IndexOf( _
                                 Global.App.Strings.StringTable.GetString899(), _
                                 StringComparison.OrdinalIgnoreCase) >= 0).ToList().Count
                     ' This counts StringTable.hH() elements whose text content contains the
                     ' GetString899() text, ignoring case.
                     Dim expectedFieldHyperlinkCount As Integer = _
-                        bodyEl.Descendants(WordMlNs + Global.App.Strings.StringTable.hH()).Where(Function(hyperlink As XElement) _
-                            hyperlink.Value.IndexOf( _
+                        bodyEl.Descendants(WordMlNs + Global.App.Strings.StringTable.hH()).Where(Function(instrTextEl As XElement) _
+                            instrTextEl.Value.IndexOf( _
                                 Global.App.Strings.StringTable.GetString899(), _
                                 StringComparison.OrdinalIgnoreCase) >= 0).ToList().Count
-                    Dim omittedWordParagraphCount As Integer = 0
+                    Dim fallbackParagraphCount As Integer = 0
 
                     ' Only direct children of the body are visited. Children that are neither
                     ' paragraphs nor tables are ignored, so their content never reaches
@@ -195,21 +195,21 @@ Namespace EpubValidation
                                 ' plain text with no style or formatting. The failure is counted
                                 ' so that one summary warning can be added after the loop, rather
                                 ' than losing the text.
-                                book.Paragraphs.Add(ReadParagraph(bodyChild, styleMap, relationshipMap, hyperlinkTargetMap))
+                                book.Paragraphs.Add(ReadParagraph(bodyChild, styleMap, imageMap, hyperlinkTargetMap))
                             Catch
                                 book.Paragraphs.Add(ParagraphFromPlainText(bodyChild))
-                                omittedWordParagraphCount += 1
+                                fallbackParagraphCount += 1
                             End Try
                         ElseIf bodyChild.Name = WordMlNs + Global.App.Strings.StringTable.aT() Then
                             tableCount += 1
-                            ReadTableParagraphs(bodyChild, book.Paragraphs, styleMap, relationshipMap, hyperlinkTargetMap, omittedWordParagraphCount)
+                            ReadTableParagraphs(bodyChild, book.Paragraphs, styleMap, imageMap, hyperlinkTargetMap, fallbackParagraphCount)
                         End If
                     Next
 
                     ' The count is formatted with InvariantCulture and placed between two fixed
                     ' message parts, giving one warning for all plain-text fallbacks.
-                    If omittedWordParagraphCount > 0 Then
-                        book.Warnings.Add(Global.App.Strings.StringTable.dR() + omittedWordParagraphCount.ToString( _
+                    If fallbackParagraphCount > 0 Then
+                        book.Warnings.Add(Global.App.Strings.StringTable.dR() + fallbackParagraphCount.ToString( _
                             CultureInfo.InvariantCulture) + Global.App.Strings.StringTable.aU())
                     End If
 
@@ -292,12 +292,12 @@ Namespace EpubValidation
             End If
 
             ' 先頭ページの段落数は最初の改ページで決め、改ページが読めない場合のみ見出し位置から推定する。
-            Dim secondPageBoundaryFallbackRequired As Boolean = False
+            Dim firstPageBoundaryWasFallback As Boolean = False
             ' The ByRef flag comes back true only when no page break was found and the boundary
             ' was guessed from the first level-1 heading.
             book.FirstPageParagraphCount = _
-                DetectFirstPageParagraphCount(book.Paragraphs, secondPageBoundaryFallbackRequired)
-            book.FirstPageBoundaryWasFallback = secondPageBoundaryFallbackRequired
+                DetectFirstPageParagraphCount(book.Paragraphs, firstPageBoundaryWasFallback)
+            book.FirstPageBoundaryWasFallback = firstPageBoundaryWasFallback
             Return book
         End Function
 
@@ -312,7 +312,7 @@ Namespace EpubValidation
             For Each paragraphEl As XElement In bodyEl.Descendants(WordMlNs + Global.App.Strings.StringTable.Z())
                 Dim headingLevel As Integer = GetParagraphTocHeadingLevel(paragraphEl, styleMap)
                 If headingLevel <= 0 Then Continue For
-                Dim entryTitle As String = ExtractParagraphText(paragraphEl)
+                Dim entryTitle As String = ExtractTocEntryTitle(paragraphEl)
                 If String.IsNullOrWhiteSpace(entryTitle) Then Continue For
                 ' Level is clamped to 1..3: a style level of 5 is stored as 3. TargetBookmark is
                 ' empty when no jump target is found.
@@ -362,12 +362,12 @@ Namespace EpubValidation
             If paragraphEl Is Nothing Then Return 0
             Dim pPr As XElement = paragraphEl.Element(WordMlNs + Global.App.Strings.StringTable.aA())
             Dim styleId As String = GetWordAttributeValue(If(pPr Is Nothing, Nothing, pPr.Element(WordMlNs + Global.App.Strings.StringTable.dA())), WordMlNs + Global.App.Strings.StringTable.aB())
-            Dim headingLevel As Integer = GetHeadingLevelFromStyle(NormalizeWordStyleKey(styleId))
+            Dim headingLevel As Integer = GetTocLevelFromStyleKey(NormalizeWordStyleKey(styleId))
             If headingLevel > 0 Then Return headingLevel
             If Not String.IsNullOrWhiteSpace(styleId) Then
                 Dim styleInfo As StyleDefinition = Nothing
                 If styleMap.TryGetValue(styleId, styleInfo) AndAlso styleInfo IsNot Nothing Then
-                    headingLevel = GetHeadingLevelFromStyle(NormalizeWordStyleKey(styleInfo.Name))
+                    headingLevel = GetTocLevelFromStyleKey(NormalizeWordStyleKey(styleInfo.Name))
                     If headingLevel > 0 Then Return headingLevel
                 End If
             End If
@@ -378,7 +378,7 @@ Namespace EpubValidation
         ''' The pattern's first capture group must parse as an integer. A match whose group is not a
         ''' number returns 0, the same as no match at all.
         ''' </summary>
-        Private Shared Function GetHeadingLevelFromStyle(styleValue As String) As Integer
+        Private Shared Function GetTocLevelFromStyleKey(styleValue As String) As Integer
             If String.IsNullOrWhiteSpace(styleValue) Then Return 0
             Dim matched As Match = Regex.Match(styleValue, Global.App.Strings.StringTable.BA(), RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
             If Not matched.Success Then Return 0
@@ -393,7 +393,7 @@ Namespace EpubValidation
         ''' example, text "Intro", a tab, then "12" gives "Intro". With no tab, the whole trimmed
         ''' text is kept.
         ''' </summary>
-        Private Shared Function ExtractParagraphText(paragraphEl As XElement) As String
+        Private Shared Function ExtractTocEntryTitle(paragraphEl As XElement) As String
             Dim builder As New StringBuilder()
             For Each descendantEl As XElement In paragraphEl.Descendants()
                 If descendantEl.Name = WordMlNs + Global.App.Strings.StringTable.hF() Then
@@ -412,24 +412,24 @@ Namespace EpubValidation
         End Function
 
         ''' <summary>
-        ''' The first non-blank Bb() attribute on a StringTable.dQ() element wins outright.
-        ''' Otherwise, field text from StringTable.hH() elements and Bc() attribute values from
+        ''' The first non-blank eB() attribute on a StringTable.dQ() element wins outright.
+        ''' Otherwise, field text from StringTable.hH() elements and eE() attribute values from
         ''' StringTable.aS() elements are joined, each preceded by StringTable.BC(), and searched
         ''' once with the BD() pattern.
         ''' </summary>
         Private Shared Function ReadJumpTargetBookmark(paragraphEl As XElement) As String
-            For Each fieldEl As XElement In paragraphEl.Descendants(WordMlNs + Global.App.Strings.StringTable.dQ())
-                Dim anchor As String = GetWordAttributeValue(fieldEl, WordMlNs + Global.App.Strings.StringTable.eB())
+            For Each hyperlinkEl As XElement In paragraphEl.Descendants(WordMlNs + Global.App.Strings.StringTable.dQ())
+                Dim anchor As String = GetWordAttributeValue(hyperlinkEl, WordMlNs + Global.App.Strings.StringTable.eB())
                 If Not String.IsNullOrWhiteSpace(anchor) Then Return anchor.Trim()
             Next
             ' The whole match value is returned, not a capture group, so the BD() pattern itself
             ' decides exactly which characters make up the bookmark.
             Dim instructionText As New StringBuilder()
-            For Each hyperlinkEl As XElement In paragraphEl.Descendants(WordMlNs + Global.App.Strings.StringTable.hH())
-                instructionText.Append(Global.App.Strings.StringTable.BC()).Append(hyperlinkEl.Value)
+            For Each instrTextEl As XElement In paragraphEl.Descendants(WordMlNs + Global.App.Strings.StringTable.hH())
+                instructionText.Append(Global.App.Strings.StringTable.BC()).Append(instrTextEl.Value)
             Next
-            For Each hyperlinkEl As XElement In paragraphEl.Descendants(WordMlNs + Global.App.Strings.StringTable.aS())
-                instructionText.Append(Global.App.Strings.StringTable.BC()).Append(GetWordAttributeValue(hyperlinkEl, WordMlNs + Global.App.Strings.StringTable.eE()))
+            For Each simpleFieldEl As XElement In paragraphEl.Descendants(WordMlNs + Global.App.Strings.StringTable.aS())
+                instructionText.Append(Global.App.Strings.StringTable.BC()).Append(GetWordAttributeValue(simpleFieldEl, WordMlNs + Global.App.Strings.StringTable.eE()))
             Next
             Dim bookmarkMatch As Match = Regex.Match(instructionText.ToString(), Global.App.Strings.StringTable.BD(), RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant)
             If bookmarkMatch.Success Then Return bookmarkMatch.Value
@@ -440,7 +440,7 @@ Namespace EpubValidation
         ''' Maps relationship id to target for one relationships part. A missing part gives an empty
         ''' map, while malformed XML throws to the caller, which turns it into a warning.
         ''' </summary>
-        Private Shared Function LoadRelationshipTargetMap(archive As ZipArchive, relationshipPath As String) As Dictionary(Of String, String)
+        Private Shared Function LoadHyperlinkTargetMap(archive As ZipArchive, relationshipPath As String) As Dictionary(Of String, String)
             Dim targetMap As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
             Dim relEntry As ZipArchiveEntry = archive.GetEntry(relationshipPath)
             If relEntry Is Nothing Then Return targetMap
@@ -480,19 +480,19 @@ Namespace EpubValidation
         ''' </summary>
         Private Shared Sub ApplyRunHyperlinkTarget(run As DocxRun, runEl As XElement, hyperlinkTargetMap As Dictionary(Of String, String))
             If run Is Nothing OrElse runEl Is Nothing Then Return
-            ' FirstOrDefault on Ancestors picks the innermost enclosing element. An inline Bb()
+            ' FirstOrDefault on Ancestors picks the innermost enclosing element. An inline eB()
             ' value becomes the anchor, and a relationship id found in hyperlinkTargetMap becomes
             ' the target, so one run can end up with both.
-            Dim fieldEl As XElement = runEl.Ancestors(WordMlNs + Global.App.Strings.StringTable.dQ()).FirstOrDefault()
-            If fieldEl IsNot Nothing Then
-                Dim inlineFieldTarget As String = GetWordAttributeValue(fieldEl, WordMlNs + Global.App.Strings.StringTable.eB())
-                If Not String.IsNullOrWhiteSpace(inlineFieldTarget) Then _
-                    run.HyperlinkAnchor = inlineFieldTarget.Trim()
-                Dim relationshipHyperlinkTarget As String = _
-                    GetWordAttributeValue(fieldEl, RelationshipsNs + Global.App.Strings.StringTable.BG())
-                If Not String.IsNullOrWhiteSpace(relationshipHyperlinkTarget) AndAlso hyperlinkTargetMap IsNot Nothing Then
+            Dim hyperlinkEl As XElement = runEl.Ancestors(WordMlNs + Global.App.Strings.StringTable.dQ()).FirstOrDefault()
+            If hyperlinkEl IsNot Nothing Then
+                Dim hyperlinkAnchor As String = GetWordAttributeValue(hyperlinkEl, WordMlNs + Global.App.Strings.StringTable.eB())
+                If Not String.IsNullOrWhiteSpace(hyperlinkAnchor) Then _
+                    run.HyperlinkAnchor = hyperlinkAnchor.Trim()
+                Dim hyperlinkRelationshipId As String = _
+                    GetWordAttributeValue(hyperlinkEl, RelationshipsNs + Global.App.Strings.StringTable.BG())
+                If Not String.IsNullOrWhiteSpace(hyperlinkRelationshipId) AndAlso hyperlinkTargetMap IsNot Nothing Then
                     Dim targetUri As String = Nothing
-                    If hyperlinkTargetMap.TryGetValue(relationshipHyperlinkTarget, targetUri) AndAlso _
+                    If hyperlinkTargetMap.TryGetValue(hyperlinkRelationshipId, targetUri) AndAlso _
                        Not String.IsNullOrWhiteSpace(targetUri) Then
                         run.HyperlinkTarget = targetUri.Trim()
                         Return
@@ -504,12 +504,12 @@ Namespace EpubValidation
                 Return
             End If
 
-            ' The target is taken from the first capture group of the Bg() pattern and the anchor
+            ' The target is taken from the first capture group of the eQ() pattern and the anchor
             ' from the first group of the BH() pattern. Each is set independently, so an
             ' instruction can provide either one, both or neither.
-            Dim hyperlinkEl As XElement = runEl.Ancestors(WordMlNs + Global.App.Strings.StringTable.aS()).FirstOrDefault()
-            If hyperlinkEl Is Nothing Then Return
-            Dim instructionText As String = GetWordAttributeValue(hyperlinkEl, WordMlNs + Global.App.Strings.StringTable.eE())
+            Dim simpleFieldEl As XElement = runEl.Ancestors(WordMlNs + Global.App.Strings.StringTable.aS()).FirstOrDefault()
+            If simpleFieldEl Is Nothing Then Return
+            Dim instructionText As String = GetWordAttributeValue(simpleFieldEl, WordMlNs + Global.App.Strings.StringTable.eE())
             If String.IsNullOrWhiteSpace(instructionText) Then Return
             Dim targetMatch As Match = Regex.Match( _
                 instructionText, _
@@ -534,10 +534,10 @@ Namespace EpubValidation
             Dim notesEntry As ZipArchiveEntry = archive.GetEntry(notesPath)
             If notesEntry Is Nothing Then Return notes
             Dim hyperlinkTargetMap As Dictionary(Of String, String) = _
-                LoadRelationshipTargetMap(archive, notesRelationshipPath)
+                LoadHyperlinkTargetMap(archive, notesRelationshipPath)
             ' Note paragraphs get an empty image map, so ResolveEmbeddedImage returns Nothing for
             ' every drawing inside a note and note paragraphs carry no image runs.
-            Dim relationshipMap = New Dictionary(Of String, DocxImage)(StringComparer.OrdinalIgnoreCase)
+            Dim imageMap = New Dictionary(Of String, DocxImage)(StringComparer.OrdinalIgnoreCase)
             Dim notesDoc As XDocument
             Using stream As Stream = notesEntry.Open()
                 notesDoc = XDocument.Load(stream, LoadOptions.PreserveWhitespace)
@@ -569,13 +569,13 @@ Namespace EpubValidation
                 For Each child As XElement In noteEl.Elements()
                     If child.Name = WordMlNs + Global.App.Strings.StringTable.Z() Then
                         Try
-                            note.Paragraphs.Add(ReadParagraph(child, styleMap, relationshipMap, hyperlinkTargetMap))
+                            note.Paragraphs.Add(ReadParagraph(child, styleMap, imageMap, hyperlinkTargetMap))
                         Catch
                             note.Paragraphs.Add(ParagraphFromPlainText(child))
                             noteParagraphFailureCount += 1
                         End Try
                     ElseIf child.Name = WordMlNs + Global.App.Strings.StringTable.aT() Then
-                        ReadTableParagraphs(child, note.Paragraphs, styleMap, relationshipMap, hyperlinkTargetMap, noteParagraphFailureCount)
+                        ReadTableParagraphs(child, note.Paragraphs, styleMap, imageMap, hyperlinkTargetMap, noteParagraphFailureCount)
                     End If
                 Next
                 If noteParagraphFailureCount > 0 Then
@@ -641,20 +641,20 @@ Namespace EpubValidation
             ' Each reference occurrence with no note of the same kind and id counts separately, so
             ' two references to one missing note add 2. The references stay in the paragraphs;
             ' only the warning reports them.
-            Dim omittedUnresolvedNoteCount As Integer = 0
+            Dim unresolvedNoteReferenceCount As Integer = 0
             For Each paragraph As DocxParagraph In book.Paragraphs
                 For Each run As DocxRun In paragraph.Runs
                     If run.IsNoteReference AndAlso _
                        Not book.Notes.Any(Function(candidateNote As DocxNote) candidateNote.Kind.Equals(run.NoteKind, _
                            StringComparison.OrdinalIgnoreCase) AndAlso _
                            candidateNote.Id.Equals(run.NoteId, StringComparison.OrdinalIgnoreCase)) Then
-                        omittedUnresolvedNoteCount += 1
+                        unresolvedNoteReferenceCount += 1
                     End If
                 Next
             Next
-            If omittedUnresolvedNoteCount > 0 Then
+            If unresolvedNoteReferenceCount > 0 Then
                 book.Warnings.Add(String.Format( _
-                        Global.App.Strings.StringTable.BJ(), omittedUnresolvedNoteCount))
+                        Global.App.Strings.StringTable.BJ(), unresolvedNoteReferenceCount))
             End If
         End Sub
 
@@ -698,8 +698,8 @@ Namespace EpubValidation
                     End If
                     Continue For
                 End If
-                ' Only two media types are produced: StringTable.fI() maps to BN(), and Bn() or
-                ' BO() map to Bo(). Any other extension is skipped without a warning, so such
+                ' Only two media types are produced: StringTable.fI() maps to BN(), and fL() or
+                ' BO() map to fO(). Any other extension is skipped without a warning, so such
                 ' images are later reported only through the image-count warning.
                 Dim extension As String = System.IO.Path.GetExtension(entryPath).ToLowerInvariant()
                 Dim mediaType As String
@@ -710,14 +710,14 @@ Namespace EpubValidation
                 Else
                     Continue For
                 End If
-                ' A BO() extension is renamed to Bn() in the output file name, so both spellings
+                ' A BO() extension is renamed to fL() in the output file name, so both spellings
                 ' give the same extension.
                 Dim normalizedFileExtension As String = If(extension = Global.App.Strings.StringTable.BO(), _
                                                             Global.App.Strings.StringTable.fL(), _
                                                             extension)
                 Dim image As New DocxImage()
                 image.RelationshipId = relationshipId
-                ' EpubId is the BP() prefix followed by the sequence formatted with the Bp()
+                ' EpubId is the BP() prefix followed by the sequence formatted with the fR()
                 ' format string, and FileName is that id plus the normalized extension. Because
                 ' the sequence is shared, file names never collide within one book.
                 image.EpubId = Global.App.Strings.StringTable.BP() + sequence.ToString(Global.App.Strings.StringTable.fR(), _
@@ -795,7 +795,7 @@ Namespace EpubValidation
         End Function
 
         ''' <summary>
-        ''' Replaces StringTable.BU() with Bu() and splits on '/'. Empty and StringTable.F()
+        ''' Replaces StringTable.BU() with gG() and splits on '/'. Empty and StringTable.F()
         ''' segments are dropped, and a BV() segment removes the previous kept segment. A BV() at
         ''' the start has nothing to remove and is dropped, so the result can never climb above the
         ''' archive root.
@@ -1080,39 +1080,39 @@ Namespace EpubValidation
 
             ' Run elements are taken from all descendants, so runs nested inside link or ruby
             ' containers are reached too. Runs under a StringTable.fK() ancestor, and runs
-            ' containing bN() or bn() elements, are skipped completely.
-            For Each child As XElement In paragraphEl.Descendants(WordMlNs + Global.App.Strings.StringTable.fJ())
-                If child.Ancestors(WordMlNs + Global.App.Strings.StringTable.fK()).Any() OrElse _
-                   child.Descendants(WordMlNs + Global.App.Strings.StringTable.fM()).Any() OrElse _
-                   child.Descendants(WordMlNs + Global.App.Strings.StringTable.fN()).Any() Then Continue For
+            ' containing fM() or fN() elements, are skipped completely.
+            For Each runEl As XElement In paragraphEl.Descendants(WordMlNs + Global.App.Strings.StringTable.fJ())
+                If runEl.Ancestors(WordMlNs + Global.App.Strings.StringTable.fK()).Any() OrElse _
+                   runEl.Descendants(WordMlNs + Global.App.Strings.StringTable.fM()).Any() OrElse _
+                   runEl.Descendants(WordMlNs + Global.App.Strings.StringTable.fN()).Any() Then Continue For
 
                 ' A note reference becomes a run with empty text that carries the note kind and
                 ' id. The label is filled in later by ResolveDocxNoteLabels. The footnote check
                 ' comes first, so a run holding both kinds of reference is treated as a footnote.
                 Dim footnoteReference As XElement = _
-                    child.Descendants(WordMlNs + Global.App.Strings.StringTable.dP()).FirstOrDefault()
+                    runEl.Descendants(WordMlNs + Global.App.Strings.StringTable.dP()).FirstOrDefault()
                 If footnoteReference IsNot Nothing Then
-                    Dim noteRun As DocxRun = ReadRun(child, String.Empty, paragraph, styleMap)
+                    Dim noteRun As DocxRun = ReadRun(runEl, String.Empty, paragraph, styleMap)
                     noteRun.NoteKind = Global.App.Strings.StringTable.aL()
                     noteRun.NoteId = GetWordAttributeValue(footnoteReference, WordMlNs + Global.App.Strings.StringTable.BG())
-                    ApplyRunHyperlinkTarget(noteRun, child, hyperlinkTargetMap)
+                    ApplyRunHyperlinkTarget(noteRun, runEl, hyperlinkTargetMap)
                     paragraph.Runs.Add(noteRun)
                 Else
                     Dim endnoteReference As XElement = _
-                        child.Descendants(WordMlNs + Global.App.Strings.StringTable.aR()).FirstOrDefault()
+                        runEl.Descendants(WordMlNs + Global.App.Strings.StringTable.aR()).FirstOrDefault()
                     If endnoteReference IsNot Nothing Then
-                        Dim noteRun As DocxRun = ReadRun(child, String.Empty, paragraph, styleMap)
+                        Dim noteRun As DocxRun = ReadRun(runEl, String.Empty, paragraph, styleMap)
                         noteRun.NoteKind = Global.App.Strings.StringTable.aN()
                         noteRun.NoteId = GetWordAttributeValue(endnoteReference, _
                             WordMlNs + Global.App.Strings.StringTable.BG())
-                        ApplyRunHyperlinkTarget(noteRun, child, hyperlinkTargetMap)
+                        ApplyRunHyperlinkTarget(noteRun, runEl, hyperlinkTargetMap)
                         paragraph.Runs.Add(noteRun)
                     Else
                         ' Each drawing in the run becomes its own image run, added before any text
                         ' run from the same element. Drawings that ResolveEmbeddedImage cannot
                         ' match are dropped here without notice.
-                        For Each pictureEl As XElement In child.Descendants(WordMlNs + Global.App.Strings.StringTable.aP())
-                            Dim imageRun As DocxRun = ResolveEmbeddedImage(pictureEl, images)
+                        For Each drawingEl As XElement In runEl.Descendants(WordMlNs + Global.App.Strings.StringTable.aP())
+                            Dim imageRun As DocxRun = ResolveEmbeddedImage(drawingEl, images)
                             If imageRun IsNot Nothing Then paragraph.Runs.Add(imageRun)
                         Next
                         ' Runs inside ruby are handled as a group. Runs in the ruby-text part are
@@ -1120,29 +1120,29 @@ Namespace EpubValidation
                         ' the whole container's text and the ruby text, and it uses that first
                         ' run's formatting. The other base runs add nothing, so the base text is
                         ' not duplicated.
-                        Dim rubyEl As XElement = child.Ancestors(WordMlNs + Global.App.Strings.StringTable.hG()).FirstOrDefault()
+                        Dim rubyEl As XElement = runEl.Ancestors(WordMlNs + Global.App.Strings.StringTable.hG()).FirstOrDefault()
                         If rubyEl IsNot Nothing Then
-                            If Not child.Ancestors(WordMlNs + Global.App.Strings.StringTable.fP()).Any() Then
+                            If Not runEl.Ancestors(WordMlNs + Global.App.Strings.StringTable.fP()).Any() Then
                                 Dim rubyContainer As XElement = _
-                                    child.Ancestors(WordMlNs + Global.App.Strings.StringTable.fQ()).FirstOrDefault()
+                                    runEl.Ancestors(WordMlNs + Global.App.Strings.StringTable.fQ()).FirstOrDefault()
                                 If rubyContainer IsNot Nothing Then
                                     Dim firstBaseRun As XElement = _
                                         rubyContainer.Descendants(WordMlNs + Global.App.Strings.StringTable.fJ()).FirstOrDefault()
                                     ' ReferenceEquals holds only for the first run found in
                                     ' document order within the container, so exactly one run per
                                     ' ruby group gets through.
-                                    If firstBaseRun IsNot Nothing AndAlso ReferenceEquals(child, firstBaseRun) Then
-                                        Dim groupText As String = ExtractTextNodeText(rubyContainer)
+                                    If firstBaseRun IsNot Nothing AndAlso ReferenceEquals(runEl, firstBaseRun) Then
+                                        Dim groupText As String = ExtractRunsText(rubyContainer)
                                         If groupText.Length <> 0 Then
                                             Dim rubyTextElement As XElement = rubyEl.Element(WordMlNs + Global.App.Strings.StringTable.fP())
                                             If rubyTextElement Is Nothing Then
                                                 rubyTextElement = rubyEl.Descendants(WordMlNs + Global.App.Strings.StringTable.fP()).FirstOrDefault()
                                             End If
                                             Dim groupRubyText As String = _
-                                                ExtractTextNodeText(rubyTextElement)
-                                            Dim rubyRun As DocxRun = ReadRun(child, groupText, paragraph, styleMap)
+                                                ExtractRunsText(rubyTextElement)
+                                            Dim rubyRun As DocxRun = ReadRun(runEl, groupText, paragraph, styleMap)
                                             rubyRun.RubyText = groupRubyText
-                                            ApplyRunHyperlinkTarget(rubyRun, child, hyperlinkTargetMap)
+                                            ApplyRunHyperlinkTarget(rubyRun, runEl, hyperlinkTargetMap)
                                             paragraph.Runs.Add(rubyRun)
                                         End If
                                     End If
@@ -1151,10 +1151,10 @@ Namespace EpubValidation
                         Else
                             ' A run whose text comes out empty, for example one holding only a
                             ' drawing, adds no text run.
-                            Dim runText As String = GetRunElementText(child)
+                            Dim runText As String = GetRunElementText(runEl)
                             If runText.Length <> 0 Then
-                                Dim normalRun As DocxRun = ReadRun(child, runText, paragraph, styleMap)
-                                ApplyRunHyperlinkTarget(normalRun, child, hyperlinkTargetMap)
+                                Dim normalRun As DocxRun = ReadRun(runEl, runText, paragraph, styleMap)
+                                ApplyRunHyperlinkTarget(normalRun, runEl, hyperlinkTargetMap)
                                 paragraph.Runs.Add(normalRun)
                             End If
                         End If
@@ -1199,12 +1199,12 @@ Namespace EpubValidation
         ''' Joins GetRunElementText over every run descendant, so tabs and breaks are converted the
         ''' same way as in ordinary runs. A Nothing container gives an empty string.
         ''' </summary>
-        Private Shared Function ExtractTextNodeText(textContainer As XElement) As String
+        Private Shared Function ExtractRunsText(textContainer As XElement) As String
             If textContainer Is Nothing Then Return String.Empty
 
             Dim builder As New StringBuilder()
-            For Each textEl As XElement In textContainer.Descendants(WordMlNs + Global.App.Strings.StringTable.fJ())
-                builder.Append(GetRunElementText(textEl))
+            For Each runEl As XElement In textContainer.Descendants(WordMlNs + Global.App.Strings.StringTable.fJ())
+                builder.Append(GetRunElementText(runEl))
             Next
             Return builder.ToString()
         End Function
@@ -1296,9 +1296,9 @@ Namespace EpubValidation
         ''' StringTable.gB() type, which ContainsPageBreak treats as a page break and which add
         ''' nothing here. Other unlisted children are ignored.
         ''' </summary>
-        Private Shared Function GetRunElementText(el As XElement) As String
+        Private Shared Function GetRunElementText(runEl As XElement) As String
             Dim sb As New StringBuilder()
-            For Each child As XElement In el.Elements()
+            For Each child As XElement In runEl.Elements()
                 If child.Name = WordMlNs + Global.App.Strings.StringTable.hF() Then
                     sb.Append(child.Value)
                 ElseIf child.Name = WordMlNs + Global.App.Strings.StringTable.dY() Then
@@ -1313,8 +1313,8 @@ Namespace EpubValidation
                 ElseIf child.Name = WordMlNs + Global.App.Strings.StringTable.gE() Then
                     sb.Append(Global.App.Strings.StringTable.gF())
                 ElseIf child.Name = WordMlNs + Global.App.Strings.StringTable.gH() Then
-                    ' A StringTable.gH() child becomes character code 173, and a bT() child
-                    ' becomes the bt() text.
+                    ' A StringTable.gH() child becomes character code 173, and a gE() child
+                    ' becomes the gF() text.
                     sb.Append(Convert.ToChar(173))
                 End If
             Next
@@ -1322,16 +1322,16 @@ Namespace EpubValidation
         End Function
 
         ''' <summary>
-        ''' True when any descendant break has the StringTable.gB() type, or when any bu() element
+        ''' True when any descendant break has the StringTable.gB() type, or when any gI() element
         ''' is present. The result sets PageBreakAfter on both read and fallback paragraphs.
         ''' </summary>
-        Private Shared Function ContainsPageBreak(el As XElement) As Boolean
-            For Each br As XElement In el.Descendants(WordMlNs + Global.App.Strings.StringTable.fZ())
+        Private Shared Function ContainsPageBreak(paragraphEl As XElement) As Boolean
+            For Each br As XElement In paragraphEl.Descendants(WordMlNs + Global.App.Strings.StringTable.fZ())
                 If GetWordAttributeValue(br, WordMlNs + Global.App.Strings.StringTable.eT()).Equals( _
                     Global.App.Strings.StringTable.gB(), StringComparison.OrdinalIgnoreCase) Then Return True
             Next
             ' Word の自動分割ページは型付き w:br として保存されないため別経路で検出する。
-            Return el.Descendants(WordMlNs + Global.App.Strings.StringTable.gI()).Any()
+            Return paragraphEl.Descendants(WordMlNs + Global.App.Strings.StringTable.gI()).Any()
         End Function
 
         ''' <summary>
@@ -1351,31 +1351,31 @@ Namespace EpubValidation
 
             ' Fallback scan up to and including the first level-1 heading. It records whether any
             ' paragraph in that range, the heading itself included, matches
-            ' IsVisibleContentParagraph.
-            Dim firstProseHeading As Integer = -1
-            Dim hasVisibleContentTable As Boolean = False
+            ' IsTitleStyleParagraph.
+            Dim firstHeading1Index As Integer = -1
+            Dim hasTitleParagraph As Boolean = False
             For i As Integer = 0 To paragraphs.Count - 1
-                If IsVisibleContentParagraph(paragraphs(i)) Then hasVisibleContentTable = True
+                If IsTitleStyleParagraph(paragraphs(i)) Then hasTitleParagraph = True
                 If paragraphs(i).IsHeading1 Then
-                    firstProseHeading = i
+                    firstHeading1Index = i
                     Exit For
                 End If
             Next
             ' The heading's index becomes the boundary only when such a paragraph was seen and the
-            ' heading is not the first paragraph. For example, paragraphs [visible-content-style,
+            ' heading is not the first paragraph. For example, paragraphs [title-style,
             ' text, Heading1] give 2 with the fallback flag set. Otherwise the result is 0.
-            If hasVisibleContentTable AndAlso firstProseHeading > 0 Then
+            If hasTitleParagraph AndAlso firstHeading1Index > 0 Then
                 boundaryWasFallback = True
-                Return firstProseHeading
+                Return firstHeading1Index
             End If
             Return 0
         End Function
 
         ''' <summary>
         ''' True when the normalized style id or style name equals one of four fixed keys: aG(),
-        ''' bV(), bv() or bW().
+        ''' gK(), gL() or gN().
         ''' </summary>
-        Private Shared Function IsVisibleContentParagraph(paragraph As DocxParagraph) As Boolean
+        Private Shared Function IsTitleStyleParagraph(paragraph As DocxParagraph) As Boolean
             Dim styleId As String = NormalizeWordStyleKey(paragraph.StyleId)
             Dim styleName As String = NormalizeWordStyleKey(paragraph.StyleName)
             Return styleId = Global.App.Strings.StringTable.aG() OrElse styleId = Global.App.Strings.StringTable.gK() OrElse _
@@ -1431,7 +1431,7 @@ Namespace EpubValidation
         End Function
 
         ''' <summary>
-        ''' Makes style ids and names comparable by removing the BC(), bq(), bz() and bt() strings
+        ''' Makes style ids and names comparable by removing the BC(), fW(), gX() and gF() strings
         ''' and lowercasing with the invariant culture. Blank input gives an empty string, so
         ''' callers can compare without null checks.
         ''' </summary>
@@ -1461,7 +1461,7 @@ Namespace EpubValidation
         End Function
 
         ''' <summary>
-        ''' Tries three font attributes in fixed order, Cb(), then CC(), then Cc(), and returns the
+        ''' Tries three font attributes in fixed order, gZ(), then CC(), then hA(), and returns the
         ''' first non-blank one. If none is set, the result is an empty string, so the caller keeps
         ''' the inherited font.
         ''' </summary>
@@ -1508,7 +1508,7 @@ Namespace EpubValidation
 
         ''' <summary>
         ''' Tri-state toggle. A missing element gives Nothing, meaning inherit. An element present
-        ''' with no value gives True. Only the CD(), Cd() and CE() values give False; any other
+        ''' with no value gives True. Only the CD(), hB() and CE() values give False; any other
         ''' value counts as True.
         ''' </summary>
         Private Shared Function ReadBooleanProperty(element As XElement) As Boolean?
@@ -1521,7 +1521,7 @@ Namespace EpubValidation
         End Function
 
         ''' <summary>
-        ''' A missing element gives Nothing. Only the Ce(), CD() and Cd() values give False. Every
+        ''' A missing element gives Nothing. Only the hC(), CD() and hB() values give False. Every
         ''' other value, including an absent one (the empty string matches none of them), gives
         ''' True.
         ''' </summary>
