@@ -93,10 +93,10 @@ Public Class InspectionTests
     Public Sub SummaryGroupsIssuesBySeverityAfterMetaExpressions()
         Dim report As New EpubReport() With {.EpubPath = "/books/本.epub", .FileSizeBytes = 1536, .TcyCount = 4, .MetaExpressionCount = 3}
         report.MetaExpressionExamples.Add("「［＃改ページ］」（a.xhtml）")
-        report.AddError("情報の行")
+        report.AddInfo("情報の行")
         report.AddWarning("警告の行")
-        report.AddInfo("  エラーの行 ")
-        report.AddInfo(" ")
+        report.AddError("  エラーの行 ")
+        report.AddError(" ")
 
         Assert.Equal(String.Join(Environment.NewLine, {
             "EPUB検査レポート", New String("="c, 40), "対象ファイル: /books/本.epub", "ファイルサイズ: 1.5 KB", "エラー: 1 / 警告: 1 / 情報: 1",

@@ -29,23 +29,23 @@ Friend NotInheritable Class EpubInspector
     Public Shared Function Validate(epubPath As String) As EpubReport
         Dim result As New EpubReport() With {.EpubPath = epubPath}
 
-        ' A blank or nonexistent path gets one info entry and an otherwise empty report, so no
+        ' A blank or nonexistent path gets one error entry and an otherwise empty report, so no
         ' FileInfo or ZIP call ever sees a bad path.
         If String.IsNullOrWhiteSpace(epubPath) OrElse Not File.Exists(epubPath) Then
-            result.AddInfo(StringTable.GetString737())
+            result.AddError(StringTable.GetString737())
             Return result
         End If
 
         result.FileSizeBytes = New FileInfo(epubPath).Length
 
         ' The separate EpubValidator pass runs on the path before the archive is opened here. When
-        ' its IsValid is false, each of its messages is copied into this report as an info entry.
+        ' its IsValid is false, each of its messages is copied into this report as an error entry.
         Dim archiveResult As ValidationReport = EpubValidator.Validate(epubPath)
         If archiveResult.IsValid Then
-            result.AddError(StringTable.GetString738())
+            result.AddInfo(StringTable.GetString738())
         Else
             For Each message As String In archiveResult.Messages
-                result.AddInfo(message)
+                result.AddError(message)
             Next
         End If
 
@@ -69,13 +69,13 @@ Friend NotInheritable Class EpubInspector
                 ValidateStyleStructure(archive, result)
             End Using
         Catch ex As Exception
-            result.AddInfo(StringTable.GetString739() & ex.Message)
+            result.AddError(StringTable.GetString739() & ex.Message)
         End Try
 
         ' Tested only after every step has run, so it sees the final error and warning totals,
         ' including entries from the catch above.
         If result.ErrorCount = 0 AndAlso result.WarningCount = 0 Then
-            result.AddError(StringTable.GetString740())
+            result.AddInfo(StringTable.GetString740())
         End If
 
         Return result
@@ -108,12 +108,12 @@ Friend NotInheritable Class EpubInspector
                     xmlDocuments(entry.FullName) = XDocument.Load(stream, LoadOptions.PreserveWhitespace)
                 End Using
             Catch ex As Exception
-                result.AddInfo(StringTable.GetString742() & entry.FullName & StringTable.Cn() & ex.Message)
+                result.AddError(StringTable.GetString742() & entry.FullName & StringTable.Cn() & ex.Message)
             End Try
         Next
 
         If result.XhtmlCount = 0 Then
-            result.AddInfo(StringTable.GetString743())
+            result.AddError(StringTable.GetString743())
         End If
     End Sub
 
@@ -151,7 +151,7 @@ Friend NotInheritable Class EpubInspector
             Dim spineElement As XElement = opfDoc.Root?.Element(opfNs + StringTable.GetString483())
 
             If metadataElement Is Nothing Then
-                result.AddInfo(StringTable.GetString744())
+                result.AddError(StringTable.GetString744())
             Else
                 ' Appending String.Empty turns a missing element's Nothing into an empty string,
                 ' so Trim and the comparisons below never see Nothing.
@@ -160,7 +160,7 @@ Friend NotInheritable Class EpubInspector
                 Dim languageValue As String = (metadataElement.Element(dcNs + StringTable.GetString488())?.Value & String.Empty).Trim()
 
                 If titleValue = StringTable.GetString444() Then
-                    result.AddInfo(StringTable.GetString745())
+                    result.AddError(StringTable.GetString745())
                 End If
 
                 If authorValue = StringTable.GetString444() Then
@@ -177,7 +177,7 @@ Friend NotInheritable Class EpubInspector
             ' Without a manifest the step returns here, so the spine, table-of-contents and
             ' title-document checks below are also skipped.
             If manifestElement Is Nothing Then
-                result.AddInfo(StringTable.GetString748())
+                result.AddError(StringTable.GetString748())
                 Return
             End If
 
@@ -198,12 +198,12 @@ Friend NotInheritable Class EpubInspector
                 Dim properties As String = itemElement.Attribute(StringTable.GetString498())?.Value & String.Empty
 
                 If id = StringTable.GetString444() Then
-                    result.AddInfo(StringTable.GetString749())
+                    result.AddError(StringTable.GetString749())
                 Else
                     ' HashSet.Add returns False for a repeat, so each extra occurrence of an id
                     ' produces its own entry.
                     If Not manifestIds.Add(id) Then
-                        result.AddInfo(StringTable.GetString750() & id)
+                        result.AddError(StringTable.GetString750() & id)
                     End If
 
                     ' Keeps the first item for a repeated id, so spine lookups resolve to the
@@ -214,7 +214,7 @@ Friend NotInheritable Class EpubInspector
                 End If
 
                 If href = StringTable.GetString444() Then
-                    result.AddInfo(StringTable.GetString751() & id)
+                    result.AddError(StringTable.GetString751() & id)
                 ElseIf Not manifestHrefs.Add(href) Then
                     result.AddWarning(StringTable.GetString752() & href)
                 End If
@@ -231,17 +231,17 @@ Friend NotInheritable Class EpubInspector
             Next
 
             If Not hasNavigationDocument Then
-                result.AddInfo(StringTable.GetString755())
+                result.AddError(StringTable.GetString755())
             End If
 
             If hasVerticalWritingMode Then
-                result.AddError(StringTable.GetString756())
+                result.AddInfo(StringTable.GetString756())
             Else
-                result.AddError(StringTable.GetString757())
+                result.AddInfo(StringTable.GetString757())
             End If
 
             If spineElement Is Nothing Then
-                result.AddInfo(StringTable.GetString758())
+                result.AddError(StringTable.GetString758())
             Else
                 Dim spineItemCount As Integer = 0
 
@@ -252,14 +252,14 @@ Friend NotInheritable Class EpubInspector
 
                     Dim idRef As String = itemRef.Attribute(StringTable.GetString496())?.Value & String.Empty
                     If idRef = StringTable.GetString444() Then
-                        result.AddInfo(StringTable.GetString759())
+                        result.AddError(StringTable.GetString759())
                     ElseIf Not manifestItems.ContainsKey(idRef) Then
-                        result.AddInfo(StringTable.GetString760() & idRef)
+                        result.AddError(StringTable.GetString760() & idRef)
                     End If
                 Next
 
                 If spineItemCount = 0 Then
-                    result.AddInfo(StringTable.GetString761())
+                    result.AddError(StringTable.GetString761())
                 End If
             End If
 
@@ -271,13 +271,13 @@ Friend NotInheritable Class EpubInspector
                 result.TocLinkCount = tocLinkCount
 
                 If tocLinkCount = 0 Then
-                    result.AddInfo(StringTable.GetString762())
+                    result.AddError(StringTable.GetString762())
                 Else
-                    result.AddError(StringTable.GetString763() & tocLinkCount.ToString() &
+                    result.AddInfo(StringTable.GetString763() & tocLinkCount.ToString() &
                                     StringTable.GetString764())
                 End If
             Else
-                result.AddInfo(StringTable.GetString765())
+                result.AddError(StringTable.GetString765())
             End If
 
             If xmlDocuments.ContainsKey(StringTable.cM()) Then
@@ -287,14 +287,14 @@ Friend NotInheritable Class EpubInspector
                 If titleLinkCount = 0 Then
                     result.AddWarning(StringTable.GetString766())
                 Else
-                    result.AddError(StringTable.GetString767() & titleLinkCount.ToString() &
+                    result.AddInfo(StringTable.GetString767() & titleLinkCount.ToString() &
                                     StringTable.GetString768())
                 End If
             Else
-                result.AddError(StringTable.GetString769())
+                result.AddInfo(StringTable.GetString769())
             End If
         Catch ex As Exception
-            result.AddInfo(StringTable.GetString770() & ex.Message)
+            result.AddError(StringTable.GetString770() & ex.Message)
         End Try
     End Sub
 
@@ -388,7 +388,7 @@ Friend NotInheritable Class EpubInspector
                 If idAttribute IsNot Nothing AndAlso
                    Not String.IsNullOrWhiteSpace(idAttribute.Value) AndAlso
                    Not elementIds.Add(idAttribute.Value) Then
-                    result.AddInfo(StringTable.GetString771() & fullName & StringTable.GetString772() & idAttribute.Value)
+                    result.AddError(StringTable.GetString771() & fullName & StringTable.GetString772() & idAttribute.Value)
                 End If
 
                 If String.Equals(element.Name.LocalName, StringTable.hG(), StringComparison.OrdinalIgnoreCase) Then
@@ -431,7 +431,7 @@ Friend NotInheritable Class EpubInspector
                     End If
 
                     If srcValue = StringTable.GetString444() Then
-                        result.AddInfo(StringTable.GetString778() & fullName)
+                        result.AddError(StringTable.GetString778() & fullName)
                     Else
                         ' The src value is resolved against the referencing document's folder.
                         ' External URLs are skipped inside ValidateImageReference, so only
@@ -504,27 +504,27 @@ Friend NotInheritable Class EpubInspector
         ' The summary entries use the totals over all documents. Each adds at most one entry
         ' however many items were found.
         If result.ExternalLinkCount > 0 Then
-            result.AddError(StringTable.GetString783() & result.ExternalLinkCount.ToString() & StringTable.GetString724())
+            result.AddInfo(StringTable.GetString783() & result.ExternalLinkCount.ToString() & StringTable.GetString724())
         End If
 
         If result.NoteReferenceCount > 0 Then
-            result.AddError(StringTable.GetString784() & result.NoteReferenceCount.ToString() & StringTable.GetString724())
+            result.AddInfo(StringTable.GetString784() & result.NoteReferenceCount.ToString() & StringTable.GetString724())
         End If
 
         If result.RubyCount > 0 Then
-            result.AddError(StringTable.GetString785() & result.RubyCount.ToString() & StringTable.GetString724())
+            result.AddInfo(StringTable.GetString785() & result.RubyCount.ToString() & StringTable.GetString724())
         End If
 
         If result.MetaExpressionCount > 0 Then
-            result.AddError(StringTable.GetString786() & result.MetaExpressionCount.ToString() & StringTable.GetString787())
+            result.AddInfo(StringTable.GetString786() & result.MetaExpressionCount.ToString() & StringTable.GetString787())
         End If
 
         If result.TcyCount > 0 Then
-            result.AddError(StringTable.GetString788() & result.TcyCount.ToString() & StringTable.GetString724())
+            result.AddInfo(StringTable.GetString788() & result.TcyCount.ToString() & StringTable.GetString724())
         End If
 
         If replacementCharacterCount > 0 Then
-            result.AddInfo(StringTable.GetString789() & replacementCharacterCount.ToString() & StringTable.GetString790())
+            result.AddError(StringTable.GetString789() & replacementCharacterCount.ToString() & StringTable.GetString790())
         End If
 
         If privateUseCharacterCount > 0 Then
@@ -657,7 +657,7 @@ Friend NotInheritable Class EpubInspector
             ' A zero-length entry is reported and not decoded, since decoding an empty stream
             ' could only fail.
             If entry.Length <= 0 Then
-                result.AddInfo(StringTable.GetString801() & entry.FullName)
+                result.AddError(StringTable.GetString801() & entry.FullName)
                 Continue For
             End If
 
@@ -665,7 +665,7 @@ Friend NotInheritable Class EpubInspector
                 Using stream = entry.Open()
                     Using loadedImage As Image = Image.FromStream(stream)
                         If loadedImage.Width <= 0 OrElse loadedImage.Height <= 0 Then
-                            result.AddInfo(StringTable.GetString802() & entry.FullName)
+                            result.AddError(StringTable.GetString802() & entry.FullName)
                         ElseIf IsEpubCoverImage(entry.FullName) Then
                             If Math.Max(loadedImage.Width, loadedImage.Height) < 1200 Then
                                 result.AddWarning(StringTable.GetString803() & entry.FullName & StringTable.GetString804() & loadedImage.Width.ToString() & StringTable.GetString658() & loadedImage.Height.ToString() & StringTable.GetString798())
@@ -681,7 +681,7 @@ Friend NotInheritable Class EpubInspector
         Next
 
         If result.ImageCount > 0 Then
-            result.AddError(StringTable.GetString807() & result.ImageCount.ToString() & StringTable.GetString808())
+            result.AddInfo(StringTable.GetString807() & result.ImageCount.ToString() & StringTable.GetString808())
         End If
     End Sub
 
@@ -710,7 +710,7 @@ Friend NotInheritable Class EpubInspector
         End Using
 
         If cssText.IndexOf(StringTable.GetString501(), StringComparison.Ordinal) < 0 Then
-            result.AddInfo(StringTable.GetString809())
+            result.AddError(StringTable.GetString809())
         End If
 
         If cssText.IndexOf(StringTable.GetString810(), StringComparison.Ordinal) < 0 AndAlso result.RubyCount > 0 Then
@@ -784,7 +784,7 @@ Friend NotInheritable Class EpubInspector
         End If
 
         If archive.GetEntry(resolvedPath) Is Nothing Then
-            result.AddInfo(StringTable.GetString814() & referencingFullName & StringTable.GetString815() & hrefValue)
+            result.AddError(StringTable.GetString814() & referencingFullName & StringTable.GetString815() & hrefValue)
             Return
         End If
 
@@ -822,7 +822,7 @@ Friend NotInheritable Class EpubInspector
         Next
 
         If Not hasIdValue Then
-            result.AddInfo(StringTable.GetString816() & referencingFullName & StringTable.GetString815() & hrefValue)
+            result.AddError(StringTable.GetString816() & referencingFullName & StringTable.GetString815() & hrefValue)
         End If
     End Sub
 
@@ -855,7 +855,7 @@ Friend NotInheritable Class EpubInspector
         Dim resolvedPath As String = BuildArchiveTargetPath(referencingPath, DecodeValue(targetPathPart))
 
         If archive.GetEntry(resolvedPath) Is Nothing Then
-            result.AddInfo(messagePrefix & StringTable.GetString817() & referencingPath & StringTable.GetString815() & linkHref)
+            result.AddError(messagePrefix & StringTable.GetString817() & referencingPath & StringTable.GetString815() & linkHref)
         End If
     End Sub
 

@@ -95,7 +95,7 @@ Namespace EpubValidation
         End Property
 
         ''' <summary>重大度 IssueSeverity.None の報告行を追加します。</summary>
-        Public Sub AddError(message As String)
+        Public Sub AddInfo(message As String)
             ' Each of the three public adders only picks a severity and passes the message to
             ' AddIssue, so the blank filtering and trimming apply to all of them.
             Me.AddIssue(IssueSeverity.None, message)
@@ -107,7 +107,7 @@ Namespace EpubValidation
         End Sub
 
         ''' <summary>重大度 IssueSeverity.Secondary の報告行を追加します。</summary>
-        Public Sub AddInfo(message As String)
+        Public Sub AddError(message As String)
             Me.AddIssue(IssueSeverity.Secondary, message)
         End Sub
 

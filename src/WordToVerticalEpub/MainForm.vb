@@ -1228,14 +1228,13 @@ Public NotInheritable Class MainForm
             Try
                 report = Await Task.Run(Function() EpubInspector.Validate(lastOutputPath))
                 ' Conversion warnings are added to the report as warnings and conversion
-                ' validation messages as errors. The status below is chosen after this merge, so
-                ' any conversion validation message forces the error status.
+                ' validation messages as information. The status below is chosen after this merge.
                 For Each conversionWarning In result.Warnings
                     report.AddWarning(StringTable.GetString955() + conversionWarning)
                 Next
 
                 For Each conversionMessage In result.ValidationMessages
-                    report.AddError(StringTable.GetString956() + conversionMessage)
+                    report.AddInfo(StringTable.GetString956() + conversionMessage)
                 Next
 
                 AppendLog(StringTable.GetString957() & report.ErrorCount.ToString() & StringTable.GetString708() & report.WarningCount.ToString() & StringTable.GetString709() & report.InfoCount.ToString())
