@@ -8,12 +8,12 @@ End Class
 Partial Class SettingsForm
     Inherits System.Windows.Forms.Form
 
-    Private ReadOnly purifyRuleTextBox As New System.Windows.Forms.TextBox()
-    Private ReadOnly chineseEnvTextBox As New System.Windows.Forms.TextBox()
-    Private ReadOnly englishEnvTextBox As New System.Windows.Forms.TextBox()
-    Private ReadOnly purifyRuleStatusLabel As New System.Windows.Forms.Label()
-    Private ReadOnly chineseEnvStatusLabel As New System.Windows.Forms.Label()
-    Private ReadOnly englishEnvStatusLabel As New System.Windows.Forms.Label()
+    Private ReadOnly viewerPathTextBox As New System.Windows.Forms.TextBox()
+    Private ReadOnly epubCheckJarTextBox As New System.Windows.Forms.TextBox()
+    Private ReadOnly javaPathTextBox As New System.Windows.Forms.TextBox()
+    Private ReadOnly viewerStatusLabel As New System.Windows.Forms.Label()
+    Private ReadOnly epubCheckJarStatusLabel As New System.Windows.Forms.Label()
+    Private ReadOnly javaStatusLabel As New System.Windows.Forms.Label()
 
 End Class
 End Namespace

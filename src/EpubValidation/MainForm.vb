@@ -249,9 +249,9 @@ Friend NotInheritable Class SettingsForm
 
         ' Each row pairs a text box and status label from the partial class with a browse handler
         ' and a handler that reruns detection on the current text.
-        AddConfigRow(settingsGrid, 0, StringTable.GetString39(), purifyRuleTextBox, purifyRuleStatusLabel, AddressOf HtmlRuleBrowseButton_Click, AddressOf HtmlRuleOpenEditorButton_Click)
-        AddConfigRow(settingsGrid, 1, StringTable.GetString448(), chineseEnvTextBox, chineseEnvStatusLabel, AddressOf ChineseEnvBrowseButton_Click, AddressOf ChineseEnvOpenEditorButton_Click)
-        AddConfigRow(settingsGrid, 2, StringTable.GetString835(), englishEnvTextBox, englishEnvStatusLabel, AddressOf EnglishEnvBrowseButton_Click, AddressOf EnglishEnvOpenEditorButton_Click)
+        AddConfigRow(settingsGrid, 0, StringTable.GetString39(), viewerPathTextBox, viewerStatusLabel, AddressOf ViewerBrowseButton_Click, AddressOf ViewerAutoDetectButton_Click)
+        AddConfigRow(settingsGrid, 1, StringTable.GetString448(), epubCheckJarTextBox, epubCheckJarStatusLabel, AddressOf EpubCheckJarBrowseButton_Click, AddressOf EpubCheckJarAutoDetectButton_Click)
+        AddConfigRow(settingsGrid, 2, StringTable.GetString835(), javaPathTextBox, javaStatusLabel, AddressOf JavaBrowseButton_Click, AddressOf JavaAutoDetectButton_Click)
 
         ' Right-to-left flow puts apply rightmost, then close, then about.
         Dim buttons As New FlowLayoutPanel() With {
@@ -315,7 +315,7 @@ Friend NotInheritable Class SettingsForm
     ''' are appended in call order, so rows must be added as 0, 1, 2 for each style to match its
     ''' row.
     ''' </summary>
-    Private Shared Sub AddConfigRow(grid As TableLayoutPanel, rowIndex As Integer, labelText As String, textBox As TextBox, statusLabel As Label, browseClick As EventHandler, openClick As EventHandler)
+    Private Shared Sub AddConfigRow(grid As TableLayoutPanel, rowIndex As Integer, labelText As String, textBox As TextBox, statusLabel As Label, browseClick As EventHandler, autoDetectClick As EventHandler)
         grid.RowStyles.Add(New RowStyle(SizeType.AutoSize))
 
         Dim nameLabel As New Label() With {
@@ -360,7 +360,7 @@ Friend NotInheritable Class SettingsForm
         AddHandler browseButton.Click, browseClick
         grid.Controls.Add(browseButton, 2, rowIndex)
 
-        Dim openButton As New Button() With {
+        Dim autoDetectButton As New Button() With {
             .Text = StringTable.GetString838(),
             .AutoSize = False,
             .Width = 92,
@@ -369,18 +369,18 @@ Friend NotInheritable Class SettingsForm
             .Anchor = AnchorStyles.Top,
             .Margin = New Padding(0, 5, 0, 0)
         }
-        AddHandler openButton.Click, openClick
-        grid.Controls.Add(openButton, 3, rowIndex)
+        AddHandler autoDetectButton.Click, autoDetectClick
+        grid.Controls.Add(autoDetectButton, 3, rowIndex)
     End Sub
 
     ''' <summary>
     ''' Fills every box from detection and then refreshes all three status labels in one pass.
     ''' </summary>
     Private Sub LoadConfigFiles()
-        purifyRuleTextBox.Text = InstallLocator.FindInstallPath(StringTable.GetString444())
-        chineseEnvTextBox.Text = EpubCheckRunner.FindValidatorJar(StringTable.GetString444())
+        viewerPathTextBox.Text = InstallLocator.FindInstallPath(StringTable.GetString444())
+        epubCheckJarTextBox.Text = EpubCheckRunner.FindValidatorJar(StringTable.GetString444())
         ' Unlike the first two rows, detection here is seeded with the box's current text.
-        englishEnvTextBox.Text = EpubCheckRunner.FindJavaExecutable(englishEnvTextBox.Text.Trim())
+        javaPathTextBox.Text = EpubCheckRunner.FindJavaExecutable(javaPathTextBox.Text.Trim())
         UpdateConfigFileStatus()
     End Sub
 
@@ -390,9 +390,9 @@ Friend NotInheritable Class SettingsForm
     ''' status.
     ''' </summary>
     Private Sub UpdateConfigFileStatus()
-        SetConfigStatus(purifyRuleStatusLabel, File.Exists(purifyRuleTextBox.Text), StringTable.GetString839(), StringTable.GetString840())
-        SetConfigStatus(chineseEnvStatusLabel, File.Exists(chineseEnvTextBox.Text), StringTable.GetString839(), StringTable.GetString840())
-        SetConfigStatus(englishEnvStatusLabel, File.Exists(englishEnvTextBox.Text), StringTable.GetString839(), StringTable.GetString840())
+        SetConfigStatus(viewerStatusLabel, File.Exists(viewerPathTextBox.Text), StringTable.GetString839(), StringTable.GetString840())
+        SetConfigStatus(epubCheckJarStatusLabel, File.Exists(epubCheckJarTextBox.Text), StringTable.GetString839(), StringTable.GetString840())
+        SetConfigStatus(javaStatusLabel, File.Exists(javaPathTextBox.Text), StringTable.GetString839(), StringTable.GetString840())
     End Sub
 
     ''' <summary>
@@ -413,50 +413,50 @@ Friend NotInheritable Class SettingsForm
     ''' CheckFileExists makes the dialog refuse names that do not exist, so a confirmed pick always
     ''' shows the found status; cancelling leaves the box unchanged.
     ''' </summary>
-    Private Sub HtmlRuleBrowseButton_Click(sender As Object, e As EventArgs)
+    Private Sub ViewerBrowseButton_Click(sender As Object, e As EventArgs)
         Using dialog As New OpenFileDialog()
             dialog.Title = StringTable.GetString842()
             dialog.Filter = StringTable.GetString843()
             dialog.CheckFileExists = True
-            SetInitialFileDialogPath(dialog, purifyRuleTextBox.Text)
+            SetInitialFileDialogPath(dialog, viewerPathTextBox.Text)
 
             If dialog.ShowDialog(Me) <> DialogResult.OK Then
                 Return
             End If
 
-            purifyRuleTextBox.Text = dialog.FileName
+            viewerPathTextBox.Text = dialog.FileName
             UpdateConfigFileStatus()
         End Using
     End Sub
 
-    Private Sub ChineseEnvBrowseButton_Click(sender As Object, e As EventArgs)
+    Private Sub EpubCheckJarBrowseButton_Click(sender As Object, e As EventArgs)
         Using dialog As New OpenFileDialog()
             dialog.Title = StringTable.GetString844()
             dialog.Filter = StringTable.GetString845()
             dialog.CheckFileExists = True
-            SetInitialFileDialogPath(dialog, chineseEnvTextBox.Text)
+            SetInitialFileDialogPath(dialog, epubCheckJarTextBox.Text)
 
             If dialog.ShowDialog(Me) <> DialogResult.OK Then
                 Return
             End If
 
-            chineseEnvTextBox.Text = dialog.FileName
+            epubCheckJarTextBox.Text = dialog.FileName
             UpdateConfigFileStatus()
         End Using
     End Sub
 
-    Private Sub EnglishEnvBrowseButton_Click(sender As Object, e As EventArgs)
+    Private Sub JavaBrowseButton_Click(sender As Object, e As EventArgs)
         Using dialog As New OpenFileDialog()
             dialog.Title = StringTable.GetString846()
             dialog.Filter = StringTable.GetString847()
             dialog.CheckFileExists = True
-            SetInitialFileDialogPath(dialog, englishEnvTextBox.Text)
+            SetInitialFileDialogPath(dialog, javaPathTextBox.Text)
 
             If dialog.ShowDialog(Me) <> DialogResult.OK Then
                 Return
             End If
 
-            englishEnvTextBox.Text = dialog.FileName
+            javaPathTextBox.Text = dialog.FileName
             UpdateConfigFileStatus()
         End Using
     End Sub
@@ -465,18 +465,18 @@ Friend NotInheritable Class SettingsForm
     ''' Replaces the box with whatever the locator returns for the trimmed current text, then
     ''' refreshes the status.
     ''' </summary>
-    Private Sub HtmlRuleOpenEditorButton_Click(sender As Object, e As EventArgs)
-        purifyRuleTextBox.Text = InstallLocator.FindInstallPath(purifyRuleTextBox.Text.Trim())
+    Private Sub ViewerAutoDetectButton_Click(sender As Object, e As EventArgs)
+        viewerPathTextBox.Text = InstallLocator.FindInstallPath(viewerPathTextBox.Text.Trim())
         UpdateConfigFileStatus()
     End Sub
 
-    Private Sub ChineseEnvOpenEditorButton_Click(sender As Object, e As EventArgs)
-        chineseEnvTextBox.Text = EpubCheckRunner.FindValidatorJar(chineseEnvTextBox.Text.Trim())
+    Private Sub EpubCheckJarAutoDetectButton_Click(sender As Object, e As EventArgs)
+        epubCheckJarTextBox.Text = EpubCheckRunner.FindValidatorJar(epubCheckJarTextBox.Text.Trim())
         UpdateConfigFileStatus()
     End Sub
 
-    Private Sub EnglishEnvOpenEditorButton_Click(sender As Object, e As EventArgs)
-        englishEnvTextBox.Text = EpubCheckRunner.FindJavaExecutable(englishEnvTextBox.Text.Trim())
+    Private Sub JavaAutoDetectButton_Click(sender As Object, e As EventArgs)
+        javaPathTextBox.Text = EpubCheckRunner.FindJavaExecutable(javaPathTextBox.Text.Trim())
         UpdateConfigFileStatus()
     End Sub
 
@@ -485,36 +485,36 @@ Friend NotInheritable Class SettingsForm
     ''' its warning and nothing is persisted or cleared.
     ''' </summary>
     Private Sub ApplyButton_Click(sender As Object, e As EventArgs)
-        If Not ValidateConfigFilePath(purifyRuleTextBox.Text, StringTable.GetString460(), StringTable.GetString39()) Then
+        If Not ValidateConfigFilePath(viewerPathTextBox.Text, StringTable.GetString460(), StringTable.GetString39()) Then
             Return
         End If
 
-        If Not ValidateChineseEnvPath(chineseEnvTextBox.Text) Then
+        If Not ValidateEpubCheckJarPath(epubCheckJarTextBox.Text) Then
             Return
         End If
 
-        If Not ValidateEnglishEnvPath(englishEnvTextBox.Text) Then
+        If Not ValidateJavaPath(javaPathTextBox.Text) Then
             Return
         End If
 
         ' A blank box clears the stored setting and an existing file is saved; validation above
         ' has already rejected any other non-blank value.
-        If String.IsNullOrWhiteSpace(purifyRuleTextBox.Text) Then
+        If String.IsNullOrWhiteSpace(viewerPathTextBox.Text) Then
             InstallLocator.ClearSavedPath()
-        ElseIf File.Exists(purifyRuleTextBox.Text) Then
-            InstallLocator.SaveInstallPath(purifyRuleTextBox.Text)
+        ElseIf File.Exists(viewerPathTextBox.Text) Then
+            InstallLocator.SaveInstallPath(viewerPathTextBox.Text)
         End If
 
-        If String.IsNullOrWhiteSpace(chineseEnvTextBox.Text) Then
+        If String.IsNullOrWhiteSpace(epubCheckJarTextBox.Text) Then
             EpubCheckRunner.ClearJarPath()
-        ElseIf File.Exists(chineseEnvTextBox.Text) Then
-            EpubCheckRunner.SaveJarPath(chineseEnvTextBox.Text)
+        ElseIf File.Exists(epubCheckJarTextBox.Text) Then
+            EpubCheckRunner.SaveJarPath(epubCheckJarTextBox.Text)
         End If
 
-        If String.IsNullOrWhiteSpace(englishEnvTextBox.Text) Then
+        If String.IsNullOrWhiteSpace(javaPathTextBox.Text) Then
             EpubCheckRunner.ClearJavaPath()
-        ElseIf File.Exists(englishEnvTextBox.Text) Then
-            EpubCheckRunner.SaveJavaPath(englishEnvTextBox.Text)
+        ElseIf File.Exists(javaPathTextBox.Text) Then
+            EpubCheckRunner.SaveJavaPath(javaPathTextBox.Text)
         End If
 
         ' OK is set only after every setting has been written.
@@ -540,7 +540,7 @@ Friend NotInheritable Class SettingsForm
     ''' Stricter than an extension check: the whole file name must equal the expected name ignoring
     ''' case, so a renamed copy of the file is rejected.
     ''' </summary>
-    Private Function ValidateChineseEnvPath(filePath As String) As Boolean
+    Private Function ValidateEpubCheckJarPath(filePath As String) As Boolean
         If String.IsNullOrWhiteSpace(filePath) OrElse (File.Exists(filePath) AndAlso String.Equals(Path.GetFileName(filePath), StringTable.GetString445(), StringComparison.OrdinalIgnoreCase)) Then
             Return True
         End If
@@ -552,7 +552,7 @@ Friend NotInheritable Class SettingsForm
     ''' <summary>
     ''' Same rule as the previous check, with a different expected file name and message.
     ''' </summary>
-    Private Function ValidateEnglishEnvPath(filePath As String) As Boolean
+    Private Function ValidateJavaPath(filePath As String) As Boolean
         If String.IsNullOrWhiteSpace(filePath) OrElse (File.Exists(filePath) AndAlso String.Equals(Path.GetFileName(filePath), StringTable.GetString453(), StringComparison.OrdinalIgnoreCase)) Then
             Return True
         End If
