@@ -884,7 +884,7 @@ Public NotInheritable Class MainForm
 
 
     Private Sub OnReportClick(sender As Object, e As EventArgs)
-        Using dialog = New ReportForm()
+        Using dialog = New HelpForm()
             dialog.ShowDialog(Me)
         End Using
     End Sub
@@ -1016,7 +1016,7 @@ Public NotInheritable Class MainForm
                 statusLabel.Text = StringTable.GetString928()
             End If
 
-            Using resultDialog = New ResultForm2(result)
+            Using resultDialog = New EpubCheckResultForm(result)
                 resultDialog.ShowDialog(Me)
             End Using
 

@@ -1,4 +1,4 @@
-' String table entries used by EpubValidation/MainForm2.vb, AppInfo.vb, SettingsStore.vb, ReportForm.vb, ActivationForm.vb, LicenseStorage.vb and Program.vb.
+' String table entries used by EpubValidation/AboutForm.vb, AppInfo.vb, SettingsStore.vb, HelpForm.vb, ActivationForm.vb, LicenseStorage.vb and Program.vb.
 Namespace App.Strings
     Partial Friend NotInheritable Class StringTable
         Private Sub New()

@@ -1,4 +1,4 @@
-' String table entries used by EpubValidation/EpubInspector.vb, EpubValidation/EpubValidator.vb, EpubValidation/EpubReport.vb, EpubValidation/EpubConverter.vb, EpubValidation/ResultForm2.vb, EpubValidation/TitlePageRenderer.vb and WordToVerticalEpub/MainForm.vb.
+' String table entries used by EpubValidation/EpubInspector.vb, EpubValidation/EpubValidator.vb, EpubValidation/EpubReport.vb, EpubValidation/EpubConverter.vb, EpubValidation/EpubCheckResultForm.vb, EpubValidation/TitlePageRenderer.vb and WordToVerticalEpub/MainForm.vb.
 Namespace App.Strings
     Partial Friend NotInheritable Class StringTable
         Public Shared Function GetString58() As String

@@ -1,4 +1,4 @@
-' String table entries used by WordToVerticalEpub/MainForm.vb, WordToVerticalEpub/AppUserSettings.vb, EpubValidation/MainForm.vb, EpubValidation/ActivationForm.vb, EpubValidation/EpubCheckRunner.vb and EpubValidation/EpubReport.vb.
+' String table entries used by WordToVerticalEpub/MainForm.vb, WordToVerticalEpub/AppUserSettings.vb, EpubValidation/ValidationReportForm.vb, EpubValidation/SettingsForm.vb, EpubValidation/ActivationForm.vb, EpubValidation/EpubCheckRunner.vb and EpubValidation/EpubReport.vb.
 Namespace App.Strings
     Partial Friend NotInheritable Class StringTable
         Public Shared Function GetString448() As String

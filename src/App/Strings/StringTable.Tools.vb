@@ -1,4 +1,4 @@
-' String table entries used by EpubValidation/EpubCheckRunner.vb, EpubValidation/InstallLocator.vb, EpubValidation/ResultForm.vb, EpubValidation/ResultForm2.vb, EpubValidation/MainForm.vb, EpubValidation/MainForm2.vb and EpubValidation/ActivationForm.vb.
+' String table entries used by EpubValidation/EpubCheckRunner.vb, EpubValidation/InstallLocator.vb, EpubValidation/ResultForm.vb, EpubValidation/EpubCheckResultForm.vb, EpubValidation/ValidationReportForm.vb, EpubValidation/SettingsForm.vb, EpubValidation/AboutForm.vb and EpubValidation/ActivationForm.vb.
 Namespace App.Strings
     Partial Friend NotInheritable Class StringTable
         Public Shared Function GetString1() As String

@@ -11,7 +11,7 @@ Namespace EpubValidation
 ''' button last. The dialog keeps no state after it is built, and closing it only returns
 ''' DialogResult.OK.
 ''' </summary>
-Friend NotInheritable Class MainForm2
+Friend NotInheritable Class AboutForm
 
     Public Sub New()
         AppInfo.SetIcon(Me)

@@ -5,7 +5,7 @@ Namespace EpubValidation
 ''' Help window that shows fixed explanatory text in a read-only box, with buttons to close it or to
 ''' open a manual file from the application folder.
 ''' </summary>
-Friend NotInheritable Class ReportForm
+Friend NotInheritable Class HelpForm
     ''' <summary>
     ''' Window properties are set before BuildLayout, so the controls created there pick up the
     ''' 10-point form font; the heading takes its family from Font. With Dpi scaling, the fixed
@@ -47,19 +47,19 @@ Friend NotInheritable Class ReportForm
         }
         layout.Controls.Add(label, 0, 0)
 
-        reportTextBox.Dock = DockStyle.Fill
-        reportTextBox.ReadOnly = True
-        reportTextBox.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
-        reportTextBox.BackColor = System.Drawing.SystemColors.Window
+        helpTextBox.Dock = DockStyle.Fill
+        helpTextBox.ReadOnly = True
+        helpTextBox.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        helpTextBox.BackColor = System.Drawing.SystemColors.Window
         ' With URL detection off, address-like text stays plain and cannot be clicked.
-        reportTextBox.DetectUrls = False
-        reportTextBox.ScrollBars = System.Windows.Forms.RichTextBoxScrollBars.Vertical
-        reportTextBox.Text = BuildReportText()
+        helpTextBox.DetectUrls = False
+        helpTextBox.ScrollBars = System.Windows.Forms.RichTextBoxScrollBars.Vertical
+        helpTextBox.Text = BuildHelpText()
         ' The selection is reset after filling the text so the box opens at the top with nothing
         ' selected.
-        reportTextBox.SelectionStart = 0
-        reportTextBox.SelectionLength = 0
-        layout.Controls.Add(reportTextBox, 0, 1)
+        helpTextBox.SelectionStart = 0
+        helpTextBox.SelectionLength = 0
+        layout.Controls.Add(helpTextBox, 0, 1)
 
         ' Right-to-left flow places the first added control at the right edge: Close ends up
         ' rightmost and the manual button appears to its left.
@@ -105,7 +105,7 @@ Friend NotInheritable Class ReportForm
     ''' Joins the fixed lines with the platform newline. GetString444 recurs between groups of lines
     ''' to divide the text into sections.
     ''' </summary>
-    Private Shared Function BuildReportText() As String
+    Private Shared Function BuildHelpText() As String
         Return String.Join(System.Environment.NewLine, {
             StringTable.GetString517(),
             StringTable.GetString444(),

@@ -1,5 +1,5 @@
 Namespace EpubValidation
-Partial Friend NotInheritable Class ResultForm2
+Partial Friend NotInheritable Class EpubCheckResultForm
     Inherits Form
 
     Private ReadOnly _outputBox As TextBox

@@ -1,10 +1,4 @@
 Namespace EpubValidation
-Partial Class ValidationReportForm
-    Inherits System.Windows.Forms.Form
-
-    Private ReadOnly reportTextBox As New System.Windows.Forms.TextBox()
-End Class
-
 Partial Class SettingsForm
     Inherits System.Windows.Forms.Form
 

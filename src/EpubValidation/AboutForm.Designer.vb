@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
 
 Namespace EpubValidation
-Partial Class MainForm2
+Partial Class AboutForm
     Inherits Form
 
 End Class

@@ -3,7 +3,7 @@ Imports System.Text
 Imports App.Strings
 
 Namespace EpubValidation
-Partial Friend NotInheritable Class ResultForm2
+Partial Friend NotInheritable Class EpubCheckResultForm
 
     ''' <summary>
     ''' Set once in the constructor and then only read, by BuildLayout and BuildReportText.
