@@ -17,21 +17,21 @@ Friend NotInheritable Class InstallLocator
     ''' from the last two are written back with SaveInstallPath, so a later call is answered from
     ''' the saved file without scanning disk or registry.
     ''' </summary>
-    Public Shared Function FindInstallPath(Optional ByVal initialCode As String = "") As String
-        Dim savedCode As String
+    Public Shared Function FindInstallPath(Optional ByVal viewerInput As String = "") As String
+        Dim viewerPath As String
 
         ' An argument that does not name an existing file with the expected extension normalizes
         ' to the not-found value, and the search falls through to the saved location.
-        savedCode = NormalizeToken(initialCode)
-        If savedCode <> StringTable.GetString444() Then
-            Return savedCode
+        viewerPath = NormalizeViewerPath(viewerInput)
+        If viewerPath <> StringTable.GetString444() Then
+            Return viewerPath
         End If
 
-        ' GetSavedCode returns raw text, so it is normalized here as well. A saved file that
+        ' ReadSavedViewerPath returns raw text, so it is normalized here as well. A saved file that
         ' points to a program that no longer exists is therefore ignored.
-        savedCode = NormalizeToken(GetSavedCode())
-        If savedCode <> StringTable.GetString444() Then
-            Return savedCode
+        viewerPath = NormalizeViewerPath(ReadSavedViewerPath())
+        If viewerPath <> StringTable.GetString444() Then
+            Return viewerPath
         End If
 
         Dim candidates As New List(Of String)()
@@ -53,20 +53,20 @@ Friend NotInheritable Class InstallLocator
         AddUnique(candidates, Path.Combine(programFilesX86, StringTable.GetString584()))
         AddUnique(candidates, Path.Combine(programFilesX86, StringTable.GetString585()))
 
-        ' Each candidate may start a recursive scan in FindCodeFromFiles. The first folder that
+        ' Each candidate may start a recursive scan in FindViewerInFolder. The first folder that
         ' yields a match wins, and the remaining folders are never touched.
         For Each candidate As String In candidates
-            savedCode = FindCodeFromFiles(candidate)
-            If savedCode <> StringTable.GetString444() Then
-                SaveInstallPath(savedCode)
-                Return savedCode
+            viewerPath = FindViewerInFolder(candidate)
+            If viewerPath <> StringTable.GetString444() Then
+                SaveInstallPath(viewerPath)
+                Return viewerPath
             End If
         Next
 
-        savedCode = FindCodeFromRegistry()
-        If savedCode <> StringTable.GetString444() Then
-            SaveInstallPath(savedCode)
-            Return savedCode
+        viewerPath = FindViewerFromRegistry()
+        If viewerPath <> StringTable.GetString444() Then
+            SaveInstallPath(viewerPath)
+            Return viewerPath
         End If
 
         Return StringTable.GetString444()
@@ -77,9 +77,9 @@ Friend NotInheritable Class InstallLocator
     ''' without notice. Directory and write failures are swallowed, so callers cannot tell whether
     ''' the save succeeded.
     ''' </summary>
-    Public Shared Sub SaveInstallPath(ByVal codeText As String)
-        Dim normalizedCode As String = NormalizeToken(codeText)
-        If normalizedCode = StringTable.GetString444() Then
+    Public Shared Sub SaveInstallPath(ByVal viewerInput As String)
+        Dim normalizedPath As String = NormalizeViewerPath(viewerInput)
+        If normalizedPath = StringTable.GetString444() Then
             Return
         End If
 
@@ -89,7 +89,7 @@ Friend NotInheritable Class InstallLocator
             ' CreateDirectory does nothing when the folder already exists, so first-time saves and
             ' overwrites take the same path.
             Directory.CreateDirectory(configurationDirectory)
-            File.WriteAllText(Path.Combine(configurationDirectory, StringTable.GetString586()), normalizedCode)
+            File.WriteAllText(Path.Combine(configurationDirectory, StringTable.GetString586()), normalizedPath)
         Catch
         End Try
     End Sub
@@ -100,38 +100,38 @@ Friend NotInheritable Class InstallLocator
     ''' </summary>
     Public Shared Sub ClearSavedPath()
         Try
-            Dim codeFilePath As String = Path.Combine(BuildConfigurationDirectory(), StringTable.GetString586())
-            If File.Exists(codeFilePath) Then
-                File.Delete(codeFilePath)
+            Dim settingsFile As String = Path.Combine(BuildConfigurationDirectory(), StringTable.GetString586())
+            If File.Exists(settingsFile) Then
+                File.Delete(settingsFile)
             End If
         Catch
         End Try
     End Sub
 
     ''' <summary>
-    ''' codeText is the program to run and installationPath is the file to hand to it. Both are
+    ''' viewerPath is the program to run and epubPath is the file to hand to it. Both are
     ''' checked before starting, so a missing program or missing file surfaces as
     ''' FileNotFoundException rather than as a shell error.
     ''' </summary>
-    Public Shared Sub LaunchWithFile(ByVal codeText As String, ByVal installationPath As String)
-        Dim normalizedActivationCode As String = NormalizeToken(codeText)
+    Public Shared Sub LaunchWithFile(ByVal viewerPath As String, ByVal epubPath As String)
+        Dim normalizedViewerPath As String = NormalizeViewerPath(viewerPath)
 
-        If normalizedActivationCode = StringTable.GetString444() Then
+        If normalizedViewerPath = StringTable.GetString444() Then
             Throw New FileNotFoundException(StringTable.GetString587())
         End If
 
-        If String.IsNullOrWhiteSpace(installationPath) OrElse Not File.Exists(installationPath) Then
-            Throw New FileNotFoundException(StringTable.GetString588(), installationPath)
+        If String.IsNullOrWhiteSpace(epubPath) OrElse Not File.Exists(epubPath) Then
+            Throw New FileNotFoundException(StringTable.GetString588(), epubPath)
         End If
 
-        ' The file path is made absolute and wrapped by NormalizeArguments, so a path containing
+        ' The file path is made absolute and wrapped by QuoteArgument, so a path containing
         ' spaces stays a single argument. The working directory is set to the program's own
         ' folder.
         Process.Start(New ProcessStartInfo With {
-            .FileName = normalizedActivationCode,
-            .Arguments = NormalizeArguments(Path.GetFullPath(installationPath)),
+            .FileName = normalizedViewerPath,
+            .Arguments = QuoteArgument(Path.GetFullPath(epubPath)),
             .UseShellExecute = True,
-            .WorkingDirectory = Path.GetDirectoryName(normalizedActivationCode)
+            .WorkingDirectory = Path.GetDirectoryName(normalizedViewerPath)
         })
     End Sub
 
@@ -140,7 +140,7 @@ Friend NotInheritable Class InstallLocator
     ''' only then scans the whole tree. Any enumeration error, such as a denied subfolder, ends the
     ''' scan at that point and yields the not-found value.
     ''' </summary>
-    Private Shared Function FindCodeFromFiles(ByVal directoryPath As String) As String
+    Private Shared Function FindViewerInFolder(ByVal directoryPath As String) As String
         If String.IsNullOrWhiteSpace(directoryPath) OrElse Not Directory.Exists(directoryPath) Then
             Return StringTable.GetString444()
         End If
@@ -156,12 +156,12 @@ Friend NotInheritable Class InstallLocator
         Try
             ' The search pattern only narrows what the file system returns. The name test below
             ' decides the match, ignoring both case and extension.
-            For Each fileName As String In Directory.EnumerateFiles(directoryPath, StringTable.GetString591(), SearchOption.AllDirectories)
-                Dim fileNameWithoutExtension As String = Path.GetFileNameWithoutExtension(fileName)
+            For Each filePath As String In Directory.EnumerateFiles(directoryPath, StringTable.GetString591(), SearchOption.AllDirectories)
+                Dim fileNameWithoutExtension As String = Path.GetFileNameWithoutExtension(filePath)
 
                 If fileNameWithoutExtension.Equals(StringTable.GetString592(), StringComparison.OrdinalIgnoreCase) OrElse
                    fileNameWithoutExtension.Equals(StringTable.t(), StringComparison.OrdinalIgnoreCase) Then
-                    Return Path.GetFullPath(fileName)
+                    Return Path.GetFullPath(filePath)
                 End If
             Next
         Catch
@@ -172,10 +172,10 @@ Friend NotInheritable Class InstallLocator
 
     ''' <summary>
     ''' Searches the current user's hive before the machine hive, and within each hive both
-    ''' uninstall key paths. It returns the first entry whose install folder FindCodeFromFiles can
+    ''' uninstall key paths. It returns the first entry whose install folder FindViewerInFolder can
     ''' resolve.
     ''' </summary>
-    Private Shared Function FindCodeFromRegistry() As String
+    Private Shared Function FindViewerFromRegistry() As String
         Dim registryRoots As Microsoft.Win32.RegistryKey() = {Microsoft.Win32.Registry.CurrentUser, Microsoft.Win32.Registry.LocalMachine}
         Dim uninstallKeys As String() = {StringTable.GetString593(), StringTable.GetString594()}
 
@@ -197,7 +197,7 @@ Friend NotInheritable Class InstallLocator
 
                                 ' Convert.ToString turns a missing registry value into an empty
                                 ' string, so entries without a value don't throw here. An empty
-                                ' install location makes FindCodeFromFiles return the not-found
+                                ' install location makes FindViewerInFolder return the not-found
                                 ' value.
                                 Dim displayName As String = Convert.ToString(subKey.GetValue(StringTable.GetString595()))
 
@@ -205,10 +205,10 @@ Friend NotInheritable Class InstallLocator
                                     Continue For
                                 End If
 
-                                Dim installationLocation As String = FindCodeFromFiles(Convert.ToString(subKey.GetValue(StringTable.GetString596())))
+                                Dim viewerPath As String = FindViewerInFolder(Convert.ToString(subKey.GetValue(StringTable.GetString596())))
 
-                                If installationLocation <> StringTable.GetString444() Then
-                                    Return installationLocation
+                                If viewerPath <> StringTable.GetString444() Then
+                                    Return viewerPath
                                 End If
                             End Using
                         Next
@@ -226,20 +226,20 @@ Friend NotInheritable Class InstallLocator
     ''' caller to normalize. A valid file under the older folder name is copied to the current
     ''' location, so later reads take the first branch.
     ''' </summary>
-    Private Shared Function GetSavedCode() As String
+    Private Shared Function ReadSavedViewerPath() As String
         Try
-            Dim configuredCodePath As String = Path.Combine(BuildConfigurationDirectory(), StringTable.GetString586())
-            If File.Exists(configuredCodePath) Then
-                Return File.ReadAllText(configuredCodePath).Trim()
+            Dim settingsFile As String = Path.Combine(BuildConfigurationDirectory(), StringTable.GetString586())
+            If File.Exists(settingsFile) Then
+                Return File.ReadAllText(settingsFile).Trim()
             End If
 
-            Dim legacyCodePath As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), StringTable.GetString459(), StringTable.GetString586())
-            If File.Exists(legacyCodePath) Then
-                Dim savedCode As String = File.ReadAllText(legacyCodePath).Trim()
+            Dim legacyFile As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), StringTable.GetString459(), StringTable.GetString586())
+            If File.Exists(legacyFile) Then
+                Dim legacyPath As String = File.ReadAllText(legacyFile).Trim()
 
-                If NormalizeToken(savedCode) <> StringTable.GetString444() Then
-                    SaveInstallPath(savedCode)
-                    Return savedCode
+                If NormalizeViewerPath(legacyPath) <> StringTable.GetString444() Then
+                    SaveInstallPath(legacyPath)
+                    Return legacyPath
                 End If
             End If
         Catch
@@ -261,13 +261,13 @@ Friend NotInheritable Class InstallLocator
     ''' is returned only if that file exists with the expected extension. Invalid path characters
     ''' throw inside GetFullPath, and that case ends in the not-found value.
     ''' </summary>
-    Private Shared Function NormalizeToken(ByVal codeText As String) As String
-        If String.IsNullOrWhiteSpace(codeText) Then
+    Private Shared Function NormalizeViewerPath(ByVal candidate As String) As String
+        If String.IsNullOrWhiteSpace(candidate) Then
             Return StringTable.GetString444()
         End If
 
         Try
-            Dim fullPath As String = Path.GetFullPath(codeText.Trim().Trim(ControlChars.Quote))
+            Dim fullPath As String = Path.GetFullPath(candidate.Trim().Trim(ControlChars.Quote))
 
             If File.Exists(fullPath) AndAlso String.Equals(Path.GetExtension(fullPath), StringTable.GetString460(), StringComparison.OrdinalIgnoreCase) Then
                 Return fullPath
@@ -297,7 +297,7 @@ Friend NotInheritable Class InstallLocator
         values.Add(value)
     End Sub
 
-    Private Shared Function NormalizeArguments(ByVal value As String) As String
+    Private Shared Function QuoteArgument(ByVal value As String) As String
         Dim quote As String = StringTable.w()
 
         Return quote & value & quote
