@@ -14,7 +14,7 @@ Friend NotInheritable Class EpubCheckRunner
     End Sub
 
     ' =============================================================
-    ' Flat Check Runtime JAR lokacij
+    ' EPUBCheck JAR location
     ' =============================================================
 
     Public Shared Function FindValidatorJar(Optional jarInput As String = "") As String
@@ -25,8 +25,7 @@ Friend NotInheritable Class EpubCheckRunner
 
         ' ReadSavedJarPath can return unvalidated text, so it is normalized again here; a saved
         ' path whose file no longer exists falls through to the search.
-        Dim savedPath As String = ReadSavedJarPath()
-        Dim savedJar As String = NormalizeJarPath(savedPath)
+        Dim savedJar As String = NormalizeJarPath(ReadSavedJarPath())
         If savedJar <> StringTable.GetString444() Then Return savedJar
 
 
@@ -96,7 +95,7 @@ Friend NotInheritable Class EpubCheckRunner
     End Sub
 
     ' =============================================================
-    ' Izvršavanje Entry Point-a
+    ' Running EPUBCheck
     ' =============================================================
 
     Public Shared Async Function ValidateEpubAsync(jarInput As String, epubInput As String) As Task(Of ValidationResult)
@@ -243,7 +242,7 @@ Friend NotInheritable Class EpubCheckRunner
     End Function
 
     ' =============================================================
-    ' Flat Check Runtime Java putanja
+    ' EPUBCheck Java path
     ' =============================================================
 
     Public Shared Function FindJavaExecutable(Optional javaInput As String = "") As String
@@ -252,8 +251,7 @@ Friend NotInheritable Class EpubCheckRunner
         Dim normalized As String = NormalizeJavaPath(javaInput)
         If normalized <> StringTable.GetString444() Then Return normalized
 
-        Dim savedPath As String = ReadSavedJavaPath()
-        Dim savedJava As String = NormalizeJavaPath(savedPath)
+        Dim savedJava As String = NormalizeJavaPath(ReadSavedJavaPath())
         If savedJava <> StringTable.GetString444() Then Return savedJava
 
         ' The executable is looked for two levels in: the folder named by this variable, then a

@@ -54,7 +54,7 @@ Friend NotInheritable Class EpubInspector
             ' block. Any exception escaping a step, such as a bad ZIP or a stylesheet read
             ' failure, skips the remaining steps and lands in the catch below.
             Using archive As ZipArchive = ZipFile.OpenRead(epubPath)
-                ' Keyed by entry FullName, ignoring case. ValidateRequiredEntries fills it, and
+                ' Keyed by entry FullName, ignoring case. LoadXhtmlDocuments fills it, and
                 ' the OPF, content and link checks then look up the parsed documents without
                 ' reloading them.
                 Dim xmlDocuments As New Dictionary(Of String, XDocument)(StringComparer.OrdinalIgnoreCase)
@@ -62,7 +62,7 @@ Friend NotInheritable Class EpubInspector
                 ' The order matters: documents must be parsed before the OPF and content steps
                 ' read the map. ValidateStyleStructure must come after ValidateContentStructure
                 ' because it tests the RubyCount and TcyCount totals that step sets.
-                ValidateRequiredEntries(archive, xmlDocuments, result)
+                LoadXhtmlDocuments(archive, xmlDocuments, result)
                 ValidateOpfStructure(archive, xmlDocuments, result)
                 ValidateContentStructure(archive, xmlDocuments, result)
                 ValidateImageStructure(archive, result)
@@ -86,7 +86,7 @@ Friend NotInheritable Class EpubInspector
     ''' counts them in XhtmlCount. Documents keep their whitespace because the later text and
     ''' character scans read node values.
     ''' </summary>
-    Private Shared Sub ValidateRequiredEntries(
+    Private Shared Sub LoadXhtmlDocuments(
         archive As ZipArchive,
         xmlDocuments As Dictionary(Of String, XDocument),
         result As EpubReport)
@@ -119,7 +119,7 @@ Friend NotInheritable Class EpubInspector
 
     ''' <summary>
     ''' Reads the package document at the cO() path and checks its metadata, manifest and spine. It
-    ''' then checks the table-of-contents and title documents already held in the map. A missing
+    ''' then checks the navigation document and TOC page already held in the map. A missing
     ''' package entry ends the step with no report entry.
     ''' </summary>
     Private Shared Sub ValidateOpfStructure(
@@ -174,8 +174,8 @@ Friend NotInheritable Class EpubInspector
                 End If
             End If
 
-            ' Without a manifest the step returns here, so the spine, table-of-contents and
-            ' title-document checks below are also skipped.
+            ' Without a manifest the step returns here, so the spine, navigation document and
+            ' TOC page checks below are also skipped.
             If manifestElement Is Nothing Then
                 result.AddError(StringTable.GetString748())
                 Return
@@ -263,11 +263,11 @@ Friend NotInheritable Class EpubInspector
                 End If
             End If
 
-            Dim tocDocument As XDocument = Nothing
+            Dim navDocument As XDocument = Nothing
             ' Looked up by the cl() path in the map. The lookup ignores case, and a document that
             ' failed to parse counts as absent.
-            If xmlDocuments.TryGetValue(StringTable.cl(), tocDocument) Then
-                Dim tocLinkCount As Integer = CountTocLinks(tocDocument)
+            If xmlDocuments.TryGetValue(StringTable.cl(), navDocument) Then
+                Dim tocLinkCount As Integer = CountTocLinks(navDocument)
                 result.TocLinkCount = tocLinkCount
 
                 If tocLinkCount = 0 Then
@@ -281,13 +281,13 @@ Friend NotInheritable Class EpubInspector
             End If
 
             If xmlDocuments.ContainsKey(StringTable.cM()) Then
-                ' CountLocalAnchors counts every link element carrying the GetString493 attribute
+                ' CountHrefAnchors counts every link element carrying the GetString493 attribute
                 ' in the cM() document, whatever it points to.
-                Dim titleLinkCount As Integer = CountLocalAnchors(xmlDocuments(StringTable.cM()))
-                If titleLinkCount = 0 Then
+                Dim tocPageLinkCount As Integer = CountHrefAnchors(xmlDocuments(StringTable.cM()))
+                If tocPageLinkCount = 0 Then
                     result.AddWarning(StringTable.GetString766())
                 Else
-                    result.AddInfo(StringTable.GetString767() & titleLinkCount.ToString() &
+                    result.AddInfo(StringTable.GetString767() & tocPageLinkCount.ToString() &
                                     StringTable.GetString768())
                 End If
             Else
@@ -299,39 +299,39 @@ Friend NotInheritable Class EpubInspector
     End Sub
 
     ''' <summary>
-    ''' Counts the links inside the first nav element whose Bh attribute, in any namespace, contains
+    ''' Counts the links inside the first nav element whose eT() attribute, in any namespace, contains
     ''' GetString818 as a case-insensitive substring. It returns 0 when the document has no root or
     ''' no such nav exists.
     ''' </summary>
-    Private Shared Function CountTocLinks(tocDocument As XDocument) As Integer
-        If tocDocument.Root Is Nothing Then
+    Private Shared Function CountTocLinks(navDocument As XDocument) As Integer
+        If navDocument.Root Is Nothing Then
             Return 0
         End If
 
-        Dim hasVerticalNavigation As Boolean = False
+        Dim hasTocNav As Boolean = False
         Dim linkCount As Integer = 0
 
         ' DescendantsAndSelf walks in document order, so with several matching nav elements only
         ' the earliest is counted, because the loop exits after it.
-        For Each navElement As XElement In tocDocument.Root.DescendantsAndSelf()
+        For Each navElement As XElement In navDocument.Root.DescendantsAndSelf()
             If Not String.Equals(navElement.Name.LocalName, StringTable.GetString753(), StringComparison.OrdinalIgnoreCase) Then
                 Continue For
             End If
 
-            Dim isVerticalNav As Boolean = False
+            Dim isTocNav As Boolean = False
             For Each navAttribute As XAttribute In navElement.Attributes()
                 If String.Equals(navAttribute.Name.LocalName, StringTable.eT(), StringComparison.OrdinalIgnoreCase) AndAlso
                    navAttribute.Value.IndexOf(StringTable.GetString818(), StringComparison.OrdinalIgnoreCase) >= 0 Then
-                    isVerticalNav = True
+                    isTocNav = True
                     Exit For
                 End If
             Next
 
-            If Not isVerticalNav Then
+            If Not isTocNav Then
                 Continue For
             End If
 
-            hasVerticalNavigation = True
+            hasTocNav = True
 
             ' Only link elements with the GetString493 attribute count; an empty attribute value
             ' still counts. For example, a matching nav holding three such links and one without
@@ -346,7 +346,7 @@ Friend NotInheritable Class EpubInspector
             Exit For
         Next
 
-        If Not hasVerticalNavigation Then
+        If Not hasTocNav Then
             Return 0
         End If
 
@@ -396,7 +396,7 @@ Friend NotInheritable Class EpubInspector
 
                     Dim hasRt As Boolean = False
 
-                    ' Only direct children named bO() are considered. A bO() element nested deeper
+                    ' Only direct children named fP() are considered. A fP() element nested deeper
                     ' inside the ruby element leaves hasRt False and triggers the missing-child
                     ' warning.
                     For Each childElement As XElement In element.Elements()
@@ -413,11 +413,11 @@ Friend NotInheritable Class EpubInspector
                     End If
                 End If
 
-                Dim tcyAttribute As XAttribute = element.Attribute(StringTable.GetString775())
+                Dim classAttribute As XAttribute = element.Attribute(StringTable.GetString775())
                 ' HasToken splits on spaces and compares ignoring case. The attribute is matched
                 ' by its plain name with no namespace.
-                If tcyAttribute IsNot Nothing AndAlso
-                   HasToken(tcyAttribute.Value, StringTable.G()) Then
+                If classAttribute IsNot Nothing AndAlso
+                   HasToken(classAttribute.Value, StringTable.G()) Then
                     result.TcyCount += 1
                 End If
 
@@ -448,7 +448,7 @@ Friend NotInheritable Class EpubInspector
                     Dim hrefValue As String = element.Attribute(StringTable.GetString493())?.Value & String.Empty
                     Dim typeValue As String = String.Empty
 
-                    ' The type attribute is matched by local name Bh and the exact namespace
+                    ' The type attribute is matched by local name eT() and the exact namespace
                     ' GetString782. An attribute with the same local name in another namespace is
                     ' ignored.
                     For Each attribute As XAttribute In element.Attributes()
@@ -482,9 +482,7 @@ Friend NotInheritable Class EpubInspector
 
             ' Root.Value concatenates every descendant text node, so the scan below covers all
             ' text in the document, including text inside ruby and link elements.
-            Dim documentText As String = xmlDoc.Root.Value
-
-            For Each ch As Char In documentText
+            For Each ch As Char In xmlDoc.Root.Value
                 ' U+FFFD is the Unicode replacement character, which usually marks text that was
                 ' decoded with the wrong encoding.
                 If ch = Convert.ToChar(&HFFFD) Then
@@ -533,7 +531,7 @@ Friend NotInheritable Class EpubInspector
     End Sub
 
     ''' <summary>
-    ''' Scans text elements of documents under the cm() path prefix, except three named files. It
+    ''' Scans text elements of documents under the hD() path prefix, except three named files. It
     ''' counts regex matches from the GetString795 pattern and keeps previews of the first few.
     ''' </summary>
     Private Shared Sub ValidateMetaExpressions(
@@ -573,9 +571,7 @@ Friend NotInheritable Class EpubInspector
                 Continue For
             End If
 
-            Dim matches As MatchCollection = metaRegex.Matches(normalizedText)
-
-            For Each match As Match In matches
+            For Each match As Match In metaRegex.Matches(normalizedText)
                 If Not match.Success Then
                     Continue For
                 End If
@@ -635,7 +631,7 @@ Friend NotInheritable Class EpubInspector
     End Function
 
     ''' <summary>
-    ''' Counts every PNG-like entry by its three lowercased suffixes, Bm(), Bn() and BO(), and
+    ''' Counts every PNG-like entry by its three lowercased suffixes, fI(), fL() and BO(), and
     ''' decodes each to check its pixel size. Each image's failure is caught on its own so one bad
     ''' file does not stop the rest.
     ''' </summary>
@@ -726,7 +722,7 @@ Friend NotInheritable Class EpubInspector
     ''' Counts every element with local name GetString781 that carries the GetString493 attribute,
     ''' regardless of what the value points to. It returns 0 for a document with no root.
     ''' </summary>
-    Private Shared Function CountLocalAnchors(xmlDoc As XDocument) As Integer
+    Private Shared Function CountHrefAnchors(xmlDoc As XDocument) As Integer
         If xmlDoc.Root Is Nothing Then
             Return 0
         End If
@@ -833,15 +829,15 @@ Friend NotInheritable Class EpubInspector
     Private Shared Sub ValidateImageReference(
         archive As ZipArchive,
         referencingPath As String,
-        linkHref As String,
+        imageSrc As String,
         result As EpubReport,
         messagePrefix As String)
 
-        If IsExternalReference(linkHref) Then
+        If IsExternalReference(imageSrc) Then
             Return
         End If
 
-        Dim targetPathPart As String = linkHref
+        Dim targetPathPart As String = imageSrc
         Dim separatorIndex As Integer = targetPathPart.IndexOf("#"c)
 
         If separatorIndex >= 0 Then
@@ -855,7 +851,7 @@ Friend NotInheritable Class EpubInspector
         Dim resolvedPath As String = BuildArchiveTargetPath(referencingPath, DecodeValue(targetPathPart))
 
         If archive.GetEntry(resolvedPath) Is Nothing Then
-            result.AddError(messagePrefix & StringTable.GetString817() & referencingPath & StringTable.GetString815() & linkHref)
+            result.AddError(messagePrefix & StringTable.GetString817() & referencingPath & StringTable.GetString815() & imageSrc)
         End If
     End Sub
 
@@ -873,7 +869,7 @@ Friend NotInheritable Class EpubInspector
             segments.Add(segment)
         Next
 
-        ' The BU() to Bu() replacement runs before splitting on '/'. Empty segments from repeated
+        ' The BU() to gG() replacement runs before splitting on '/'. Empty segments from repeated
         ' or leading separators are dropped.
         Dim relativeSegments As String() = relativePath.Replace(StringTable.BU(), StringTable.gG()).Split({"/"c}, StringSplitOptions.RemoveEmptyEntries)
 
@@ -915,9 +911,8 @@ Friend NotInheritable Class EpubInspector
             Return False
         End If
 
-        Dim valueToInspect As String = href.Trim()
         Dim parsedUri As Uri = Nothing
-        Return Uri.TryCreate(valueToInspect, UriKind.Absolute, parsedUri) AndAlso parsedUri IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(parsedUri.Scheme)
+        Return Uri.TryCreate(href.Trim(), UriKind.Absolute, parsedUri) AndAlso parsedUri IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(parsedUri.Scheme)
     End Function
 
     ''' <summary>
