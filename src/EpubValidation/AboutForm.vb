@@ -70,11 +70,11 @@ Friend NotInheritable Class AboutForm
         }
         root.Controls.Add(creditsLabel)
 
-        Dim referenceTitle = New Label With {
+        Dim helpHintLabel = New Label With {
             .Text = StringTable.GetString7(),
             .AutoSize = True
         }
-        root.Controls.Add(referenceTitle)
+        root.Controls.Add(helpHintLabel)
 
         ' Right-to-left flow pushes the single close button to the right edge of the bottom row.
         Dim buttonPanel = New FlowLayoutPanel With {

@@ -79,7 +79,7 @@ Friend NotInheritable Class HelpForm
             .Padding = New System.Windows.Forms.Padding(0)
         }
         AddHandler closeButton.Click,
-        Sub(o As System.Object, v As System.EventArgs)
+        Sub(sender As System.Object, e As System.EventArgs)
             Close()
         End Sub
 

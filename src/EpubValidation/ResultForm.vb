@@ -20,9 +20,9 @@ Friend NotInheritable Class ResultForm
     ''' Blank when InstallLocator finds nothing; both the launch button's enabled state and its
     ''' click handler test for that.
     ''' </summary>
-    Private ReadOnly _installPath As String
+    Private ReadOnly _viewerPath As String
 
-    Public Sub New(result As WordToVerticalEpub.ConversionResult, report As EpubReport, installPathHint As String)
+    Public Sub New(result As WordToVerticalEpub.ConversionResult, report As EpubReport, viewerPathHint As String)
         AppInfo.SetIcon(Me)
 
         ' Both arguments are required because BuildUi and every handler use them without further
@@ -39,7 +39,7 @@ Friend NotInheritable Class ResultForm
         _report = report
         ' Looked up once here rather than on each click, so a viewer installed while the window is
         ' open is not picked up.
-        _installPath = InstallLocator.FindInstallPath(installPathHint)
+        _viewerPath = InstallLocator.FindInstallPath(viewerPathHint)
 
         Text = StringTable.GetString18()
         StartPosition = FormStartPosition.CenterParent
@@ -102,7 +102,7 @@ Friend NotInheritable Class ResultForm
         End If
         root.Controls.Add(detailLabel, 0, 2)
 
-        Dim sourceLabel = New Label With {
+        Dim statisticsLabel = New Label With {
             .AutoSize = True,
             .MaximumSize = New Size(630, 0),
             .Margin = New Padding(0, 0, 0, 12)
@@ -115,10 +115,10 @@ Friend NotInheritable Class ResultForm
         End If
         ' Three lines: section, TOC entry and image counts; then ruby, tcy, external link and note
         ' reference counts; then the TOC source.
-        sourceLabel.Text = StringTable.GetString27() & _result.SectionCount.ToString() & StringTable.GetString28() & _result.TocEntryCount.ToString() & StringTable.GetString29() & _report.ImageCount.ToString() & Environment.NewLine &
+        statisticsLabel.Text = StringTable.GetString27() & _result.SectionCount.ToString() & StringTable.GetString28() & _result.TocEntryCount.ToString() & StringTable.GetString29() & _report.ImageCount.ToString() & Environment.NewLine &
                            StringTable.GetString30() & _report.RubyCount.ToString() & StringTable.GetString31() & _report.TcyCount.ToString() & StringTable.GetString32() & _report.ExternalLinkCount.ToString() & StringTable.GetString33() & _report.NoteReferenceCount.ToString() & Environment.NewLine &
                            StringTable.GetString34() & tocSourceText
-        root.Controls.Add(sourceLabel, 0, 3)
+        root.Controls.Add(statisticsLabel, 0, 3)
 
         ' Read-only so the path can be selected and copied but not edited; it shows the path even
         ' if the file no longer exists.
@@ -142,7 +142,7 @@ Friend NotInheritable Class ResultForm
             .Text = StringTable.GetString35(),
             .AutoSize = True,
             .Padding = New Padding(12, 6, 12, 6),
-            .Enabled = Not String.IsNullOrWhiteSpace(_installPath)
+            .Enabled = Not String.IsNullOrWhiteSpace(_viewerPath)
         }
         AddHandler launchButton.Click, AddressOf OnLaunchButtonClick
         buttonPanel.Controls.Add(launchButton)
@@ -182,7 +182,7 @@ Friend NotInheritable Class ResultForm
     Private Sub OnLaunchButtonClick(sender As Object, e As EventArgs)
         ' Repeats the enabled-state test, so a call with no viewer path shows an information
         ' message instead of trying to launch.
-        If String.IsNullOrWhiteSpace(_installPath) Then
+        If String.IsNullOrWhiteSpace(_viewerPath) Then
             MessageBox.Show(Me, StringTable.GetString38(), StringTable.GetString39(), MessageBoxButtons.OK, MessageBoxIcon.Information)
             Return
         End If
@@ -190,7 +190,7 @@ Friend NotInheritable Class ResultForm
         Try
             ' Any exception from InstallLocator.LaunchWithFile is shown in a warning box instead
             ' of escaping the click handler.
-            InstallLocator.LaunchWithFile(_installPath, _result.OutputPath)
+            InstallLocator.LaunchWithFile(_viewerPath, _result.OutputPath)
         Catch ex As Exception
             MessageBox.Show(Me, ex.Message, StringTable.GetString40(), MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try

@@ -53,15 +53,15 @@ Public NotInheritable Class MainForm
         Me.Text = AppInfo.DisplayName
         Me.StartPosition = FormStartPosition.CenterScreen
         Me.MinimumSize = New Size(900, 720)
-        Me.Size = New Size(980, 840)
+        Me.Size = New Size(DefaultWindowWidth, DefaultWindowHeight)
         Me.Font = New Font(StringTable.FontFamilyName(), 10.0F)
         Me.AutoScaleMode = AutoScaleMode.Dpi
         BuildLayout()
         LoadUserSettings()
         UpdateLicenseUi()
-        RefreshInstallStatus()
+        RefreshViewerStatus()
         RefreshValidatorStatus()
-        AddHandler Me.FormClosing, AddressOf OnFormClosing
+        AddHandler Me.FormClosing, AddressOf MainForm_FormClosing
     End Sub
 
     Private Sub BuildLayout()
@@ -76,7 +76,7 @@ Public NotInheritable Class MainForm
         rootPanel.RowStyles.Add(New RowStyle(SizeType.Percent, 100.0!))
         Me.Controls.Add(rootPanel)
         ' The first column is 100% wide and the other two auto-size, so the title label takes up
-        ' the slack and the report and settings buttons sit at the right edge.
+        ' the slack and the help and settings buttons sit at the right edge.
         Dim headerPanel = New TableLayoutPanel() With {.Dock = DockStyle.Top, .ColumnCount = 3, .AutoSize = True, .Margin = New Padding(0, 0, 0, 14)}
         With headerPanel
             .ColumnStyles.Add(New ColumnStyle(SizeType.Percent, 100.0!))
@@ -86,14 +86,14 @@ Public NotInheritable Class MainForm
         ' Left: app title
         Dim lblAppTitle = New Label() With {.Text = StringTable.GetString616(), .Dock = DockStyle.Fill, .AutoSize = True, .Font = New Font(Me.Font, FontStyle.Bold), .Anchor = AnchorStyles.Left, .Margin = New Padding(0, 7, 12, 0)}
         headerPanel.Controls.Add(lblAppTitle, 0, 0)
-        ' Center: report button
-        reportButton.Text = StringTable.GetString617()
+        ' Center: help button
+        showHelpButton.Text = StringTable.GetString617()
         ' Captions must be assigned before StyleButton runs, because the button width is measured
         ' from the current text.
-        StyleButton(reportButton)
-        reportButton.Margin = New Padding(0)
-        AddHandler reportButton.Click, AddressOf OnReportClick
-        headerPanel.Controls.Add(reportButton, 1, 0)
+        StyleButton(showHelpButton)
+        showHelpButton.Margin = New Padding(0)
+        AddHandler showHelpButton.Click, AddressOf OnHelpClick
+        headerPanel.Controls.Add(showHelpButton, 1, 0)
         ' Right: settings button
         settingsButton.Text = StringTable.GetString618()
         StyleButton(settingsButton)
@@ -412,13 +412,13 @@ Public NotInheritable Class MainForm
     ''' so the size takes effect.
     ''' </summary>
     Private Sub ApplyMainWindowSize()
-        Dim w = userSettings.MainWindowWidth
-        Dim h = userSettings.MainWindowHeight
-        If w <= 0 Then
-            w = 980
+        Dim width = userSettings.MainWindowWidth
+        Dim height = userSettings.MainWindowHeight
+        If width <= 0 Then
+            width = DefaultWindowWidth
         End If
-        If h <= 0 Then
-            h = 840
+        If height <= 0 Then
+            height = DefaultWindowHeight
         End If
 
         Dim screenBounds = Screen.PrimaryScreen.WorkingArea
@@ -427,11 +427,11 @@ Public NotInheritable Class MainForm
         Dim maxWidth = Math.Max(Me.MinimumSize.Width, screenBounds.Width)
         Dim maxHeight = Math.Max(Me.MinimumSize.Height, screenBounds.Height)
 
-        w = Math.Max(Me.MinimumSize.Width, Math.Min(w, maxWidth))
-        h = Math.Max(Me.MinimumSize.Height, Math.Min(h, maxHeight))
+        width = Math.Max(Me.MinimumSize.Width, Math.Min(width, maxWidth))
+        height = Math.Max(Me.MinimumSize.Height, Math.Min(height, maxHeight))
 
         Me.WindowState = FormWindowState.Normal
-        Me.Size = New Size(w, h)
+        Me.Size = New Size(width, height)
     End Sub
 
     Private Sub RememberMainWindowSize()
@@ -490,7 +490,7 @@ Public NotInheritable Class MainForm
         SettingsStore.Save(userSettings)
     End Sub
 
-    Private Sub OnFormClosing(sender As Object, e As FormClosingEventArgs)
+    Private Sub MainForm_FormClosing(sender As Object, e As FormClosingEventArgs)
         SaveUserSettings()
     End Sub
 
@@ -843,17 +843,17 @@ Public NotInheritable Class MainForm
     ''' StringTable.GetString444 sentinel. Exceptions blank the path box and are logged, so startup
     ''' never stops here.
     ''' </summary>
-    Private Sub RefreshInstallStatus()
+    Private Sub RefreshViewerStatus()
         Try
-            Dim installPath = InstallLocator.FindInstallPath(StringTable.GetString444())
-            installPathTextBox.Text = installPath
-            If installPath <> StringTable.GetString444() Then
+            Dim viewerPath = InstallLocator.FindInstallPath(StringTable.GetString444())
+            viewerPathTextBox.Text = viewerPath
+            If viewerPath <> StringTable.GetString444() Then
                 AppendLog(StringTable.GetString680())
             Else
                 AppendLog(StringTable.GetString681())
             End If
         Catch ex As Exception
-            installPathTextBox.Text = String.Empty
+            viewerPathTextBox.Text = String.Empty
             AppendLog(StringTable.GetString682() & ex.Message)
         End Try
     End Sub
@@ -883,7 +883,7 @@ Public NotInheritable Class MainForm
     End Sub
 
 
-    Private Sub OnReportClick(sender As Object, e As EventArgs)
+    Private Sub OnHelpClick(sender As Object, e As EventArgs)
         Using dialog = New HelpForm()
             dialog.ShowDialog(Me)
         End Using
@@ -905,7 +905,7 @@ Public NotInheritable Class MainForm
 
 
     Private Sub RefreshPaths()
-        installPathTextBox.Text = InstallLocator.FindInstallPath(StringTable.GetString444())
+        viewerPathTextBox.Text = InstallLocator.FindInstallPath(StringTable.GetString444())
         validatorJarTextBox.Text = EpubCheckRunner.FindValidatorJar(StringTable.GetString444())
     End Sub
 
@@ -936,25 +936,25 @@ Public NotInheritable Class MainForm
         End If
 
         Try
-            Dim current = InstallLocator.FindInstallPath(StringTable.GetString444())
-            If current = StringTable.GetString444() Then
+            Dim viewerPath = InstallLocator.FindInstallPath(StringTable.GetString444())
+            If viewerPath = StringTable.GetString444() Then
                 ' If the viewer is not found, the user may fix the setting on the spot. The lookup
                 ' is repeated once, and a second miss ends with a warning instead of looping.
                 If Not ConfirmOpenSettings(StringTable.GetString690(), StringTable.OpenInViewerTitle()) Then
                     Return
                 End If
 
-                current = InstallLocator.FindInstallPath(StringTable.GetString444())
-                If current = StringTable.GetString444() Then
+                viewerPath = InstallLocator.FindInstallPath(StringTable.GetString444())
+                If viewerPath = StringTable.GetString444() Then
                     MessageBox.Show(Me, StringTable.GetString691(), StringTable.OpenInViewerTitle(), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Return
                 End If
             End If
 
-            installPathTextBox.Text = current
+            viewerPathTextBox.Text = viewerPath
             ' Any exception from the launch is logged and shown as a warning. It does not change
             ' lastOutputPath or the buttons.
-            InstallLocator.LaunchWithFile(current, lastOutputPath)
+            InstallLocator.LaunchWithFile(viewerPath, lastOutputPath)
             AppendLog(StringTable.GetString692() & lastOutputPath)
         Catch ex As Exception
             AppendLog(StringTable.GetString693() + ex.Message)
@@ -974,16 +974,16 @@ Public NotInheritable Class MainForm
         ' Picks one of three messages depending on whether the jar, Java or both are missing.
         ' After the settings detour, both must resolve or the check is abandoned.
         If jarPath = StringTable.GetString444() OrElse javaPath = StringTable.GetString444() Then
-            Dim currentMessage As String
+            Dim missingToolMessage As String
             If jarPath = StringTable.GetString444() AndAlso javaPath = StringTable.GetString444() Then
-                currentMessage = StringTable.GetString917()
+                missingToolMessage = StringTable.GetString917()
             ElseIf jarPath = StringTable.GetString444() Then
-                currentMessage = StringTable.GetString918()
+                missingToolMessage = StringTable.GetString918()
             Else
-                currentMessage = StringTable.GetString919()
+                missingToolMessage = StringTable.GetString919()
             End If
 
-            If Not ConfirmOpenSettings(currentMessage, StringTable.GetString448()) Then
+            If Not ConfirmOpenSettings(missingToolMessage, StringTable.GetString448()) Then
                 Return
             End If
 
