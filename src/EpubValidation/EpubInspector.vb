@@ -141,8 +141,8 @@ Friend NotInheritable Class EpubInspector
                 opfDoc = XDocument.Load(stream)
             End Using
 
-            Dim opfNs As XNamespace = CType(StringTable.GetString482(), XNamespace)
-            Dim dcNs As XNamespace = CType(StringTable.aD(), XNamespace)
+            Dim opfNs As XNamespace = StringTable.GetString482()
+            Dim dcNs As XNamespace = StringTable.aD()
 
             ' The null-conditional on Root leaves all three elements Nothing for a rootless
             ' document, so each is reported below as missing instead of throwing.
