@@ -12,7 +12,7 @@ Friend NotInheritable Class SettingsForm
     Inherits Form
 
     ''' <summary>
-    ''' LoadConfigFiles runs after BuildLayout so the detected paths and status texts go into
+    ''' DetectToolPaths runs after BuildLayout so the detected paths and status texts go into
     ''' controls that are already placed in the grid.
     ''' </summary>
     Public Sub New()
@@ -24,7 +24,7 @@ Friend NotInheritable Class SettingsForm
         Font = New Font(StringTable.GetString1(), 10)
         AutoScaleMode = AutoScaleMode.Dpi
         BuildLayout()
-        LoadConfigFiles()
+        DetectToolPaths()
     End Sub
 
     Private Sub BuildLayout()
@@ -74,9 +74,9 @@ Friend NotInheritable Class SettingsForm
 
         ' Each row pairs a text box and status label from the partial class with a browse handler
         ' and a handler that reruns detection on the current text.
-        AddConfigRow(settingsGrid, 0, StringTable.GetString39(), viewerPathTextBox, viewerStatusLabel, AddressOf ViewerBrowseButton_Click, AddressOf ViewerAutoDetectButton_Click)
-        AddConfigRow(settingsGrid, 1, StringTable.GetString448(), epubCheckJarTextBox, epubCheckJarStatusLabel, AddressOf EpubCheckJarBrowseButton_Click, AddressOf EpubCheckJarAutoDetectButton_Click)
-        AddConfigRow(settingsGrid, 2, StringTable.GetString835(), javaPathTextBox, javaStatusLabel, AddressOf JavaBrowseButton_Click, AddressOf JavaAutoDetectButton_Click)
+        AddToolPathRow(settingsGrid, 0, StringTable.GetString39(), viewerPathTextBox, viewerStatusLabel, AddressOf ViewerBrowseButton_Click, AddressOf ViewerAutoDetectButton_Click)
+        AddToolPathRow(settingsGrid, 1, StringTable.GetString448(), epubCheckJarTextBox, epubCheckJarStatusLabel, AddressOf EpubCheckJarBrowseButton_Click, AddressOf EpubCheckJarAutoDetectButton_Click)
+        AddToolPathRow(settingsGrid, 2, StringTable.GetString835(), javaPathTextBox, javaStatusLabel, AddressOf JavaBrowseButton_Click, AddressOf JavaAutoDetectButton_Click)
 
         ' Right-to-left flow puts apply rightmost, then close, then about.
         Dim buttons As New FlowLayoutPanel() With {
@@ -140,7 +140,7 @@ Friend NotInheritable Class SettingsForm
     ''' are appended in call order, so rows must be added as 0, 1, 2 for each style to match its
     ''' row.
     ''' </summary>
-    Private Shared Sub AddConfigRow(grid As TableLayoutPanel, rowIndex As Integer, labelText As String, textBox As TextBox, statusLabel As Label, browseClick As EventHandler, autoDetectClick As EventHandler)
+    Private Shared Sub AddToolPathRow(grid As TableLayoutPanel, rowIndex As Integer, labelText As String, textBox As TextBox, statusLabel As Label, browseClick As EventHandler, autoDetectClick As EventHandler)
         grid.RowStyles.Add(New RowStyle(SizeType.AutoSize))
 
         Dim nameLabel As New Label() With {
@@ -201,12 +201,12 @@ Friend NotInheritable Class SettingsForm
     ''' <summary>
     ''' Fills every box from detection and then refreshes all three status labels in one pass.
     ''' </summary>
-    Private Sub LoadConfigFiles()
+    Private Sub DetectToolPaths()
         viewerPathTextBox.Text = InstallLocator.FindInstallPath(StringTable.GetString444())
         epubCheckJarTextBox.Text = EpubCheckRunner.FindValidatorJar(StringTable.GetString444())
         ' Unlike the first two rows, detection here is seeded with the box's current text.
         javaPathTextBox.Text = EpubCheckRunner.FindJavaExecutable(javaPathTextBox.Text.Trim())
-        UpdateConfigFileStatus()
+        UpdateToolPathStatus()
     End Sub
 
     ''' <summary>
@@ -214,17 +214,17 @@ Friend NotInheritable Class SettingsForm
     ''' applying. File.Exists returns false for an empty path, so a blank box shows the missing
     ''' status.
     ''' </summary>
-    Private Sub UpdateConfigFileStatus()
-        SetConfigStatus(viewerStatusLabel, File.Exists(viewerPathTextBox.Text), StringTable.GetString839(), StringTable.GetString840())
-        SetConfigStatus(epubCheckJarStatusLabel, File.Exists(epubCheckJarTextBox.Text), StringTable.GetString839(), StringTable.GetString840())
-        SetConfigStatus(javaStatusLabel, File.Exists(javaPathTextBox.Text), StringTable.GetString839(), StringTable.GetString840())
+    Private Sub UpdateToolPathStatus()
+        SetToolPathStatus(viewerStatusLabel, File.Exists(viewerPathTextBox.Text), StringTable.GetString839(), StringTable.GetString840())
+        SetToolPathStatus(epubCheckJarStatusLabel, File.Exists(epubCheckJarTextBox.Text), StringTable.GetString839(), StringTable.GetString840())
+        SetToolPathStatus(javaStatusLabel, File.Exists(javaPathTextBox.Text), StringTable.GetString839(), StringTable.GetString840())
     End Sub
 
     ''' <summary>
     ''' Both states use the same prefix and differ only in the appended text and the colour: dark
     ''' green when the file exists, firebrick when it is missing.
     ''' </summary>
-    Private Shared Sub SetConfigStatus(label As Label, exists As Boolean, existsText As String, missingText As String)
+    Private Shared Sub SetToolPathStatus(label As Label, exists As Boolean, existsText As String, missingText As String)
         If exists Then
             label.Text = StringTable.GetString841() & existsText
             label.ForeColor = Color.DarkGreen
@@ -250,7 +250,7 @@ Friend NotInheritable Class SettingsForm
             End If
 
             viewerPathTextBox.Text = dialog.FileName
-            UpdateConfigFileStatus()
+            UpdateToolPathStatus()
         End Using
     End Sub
 
@@ -266,7 +266,7 @@ Friend NotInheritable Class SettingsForm
             End If
 
             epubCheckJarTextBox.Text = dialog.FileName
-            UpdateConfigFileStatus()
+            UpdateToolPathStatus()
         End Using
     End Sub
 
@@ -282,7 +282,7 @@ Friend NotInheritable Class SettingsForm
             End If
 
             javaPathTextBox.Text = dialog.FileName
-            UpdateConfigFileStatus()
+            UpdateToolPathStatus()
         End Using
     End Sub
 
@@ -292,17 +292,17 @@ Friend NotInheritable Class SettingsForm
     ''' </summary>
     Private Sub ViewerAutoDetectButton_Click(sender As Object, e As EventArgs)
         viewerPathTextBox.Text = InstallLocator.FindInstallPath(viewerPathTextBox.Text.Trim())
-        UpdateConfigFileStatus()
+        UpdateToolPathStatus()
     End Sub
 
     Private Sub EpubCheckJarAutoDetectButton_Click(sender As Object, e As EventArgs)
         epubCheckJarTextBox.Text = EpubCheckRunner.FindValidatorJar(epubCheckJarTextBox.Text.Trim())
-        UpdateConfigFileStatus()
+        UpdateToolPathStatus()
     End Sub
 
     Private Sub JavaAutoDetectButton_Click(sender As Object, e As EventArgs)
         javaPathTextBox.Text = EpubCheckRunner.FindJavaExecutable(javaPathTextBox.Text.Trim())
-        UpdateConfigFileStatus()
+        UpdateToolPathStatus()
     End Sub
 
     ''' <summary>
@@ -310,7 +310,7 @@ Friend NotInheritable Class SettingsForm
     ''' its warning and nothing is persisted or cleared.
     ''' </summary>
     Private Sub ApplyButton_Click(sender As Object, e As EventArgs)
-        If Not ValidateConfigFilePath(viewerPathTextBox.Text, StringTable.GetString460(), StringTable.GetString39()) Then
+        If Not ValidateToolPath(viewerPathTextBox.Text, StringTable.GetString460(), StringTable.GetString39()) Then
             Return
         End If
 
@@ -352,7 +352,7 @@ Friend NotInheritable Class SettingsForm
     ''' must match ignoring case. Path.GetExtension keeps the leading dot, so C:\a\b.TXT yields
     ''' .TXT.
     ''' </summary>
-    Private Function ValidateConfigFilePath(filePath As String, extension As String, fileTypeDisplayName As String) As Boolean
+    Private Function ValidateToolPath(filePath As String, extension As String, fileTypeDisplayName As String) As Boolean
         If String.IsNullOrWhiteSpace(filePath) OrElse (File.Exists(filePath) AndAlso String.Equals(Path.GetExtension(filePath), extension, StringComparison.OrdinalIgnoreCase)) Then
             Return True
         End If
